@@ -9,4 +9,12 @@ Module Funcoes
         fileName = System.IO.Path.GetFileName(mName)
         Return pathName
     End Function
+
+    ''' <summary>
+    ''' A whole number of minutes from varMin to varMax. Kept in this module so that unqualified
+    ''' calls find it before Visual Basic's own Randomize.
+    ''' </summary>
+    Function Randomize(ByVal varMin As Integer, ByVal varMax As Integer) As Integer
+        Return cFuncoes.vRandom.Next(varMin, varMax + 1)
+    End Function
 End Module

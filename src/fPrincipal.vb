@@ -1235,17 +1235,17 @@ Public Class fPrincipal
                 vTabela = varMyCon.MySql_ShowTabelas()
 
                 For varLinha = 0 To vTabela.Rows.Count - 1
-                    varTable = vTabela(varLinha)("Name")
+                    varTable = vTabela.Rows(varLinha)("Name")
 
                     If varTable = "nfe_municipios" Then Continue For
                     If varTable = "produtos_ncm" Then Continue For
-                    If IsNumeric(vTabela(varLinha)("Rows")) = False Then Continue For
+                    If IsNumeric(vTabela.Rows(varLinha)("Rows")) = False Then Continue For
 
                     Dim varRegsCopiados As Long
                     ' Dumps the table in 5000-row chunks. The count is floored and the loop bound
                     ' is inclusive, so 12000 rows gives Int(2.4) = 2 and offsets 0, 5000 and
                     ' 10000. The filter "1" keeps every row and LIMIT picks the chunk.
-                    varRegsCopiados = Int(vTabela(varLinha)("Rows") / 5000)
+                    varRegsCopiados = Int(vTabela.Rows(varLinha)("Rows") / 5000)
                     For varContLoop = 0 To varRegsCopiados
                         AddLogTXT(varBancoAtual & "--Copiando -- " & varTable & " " & varContLoop * 5000)
                         AddLogArqTXT(varBancoAtual & "--Copiando -- " & varTable, "bck")

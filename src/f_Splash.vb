@@ -33,7 +33,7 @@ Public Class fSplash
 
                 If vgADOComLoc.vADOComLoc.State = ConnectionState.Open Then
                     'Se tem conexão com banco
-                    varServidorWebBool = Config_PontoNet2("ServidorWeb", "0", False, False)
+                    varServidorWebBool = Config_VeltaTia2("ServidorWeb", "0", False, False)
                     ' The web database is tried only when the local one opened and the ServidorWeb
                     ' setting is on.
                     If varServidorWebBool = True Then
