@@ -5,7 +5,7 @@ set -euo pipefail
 ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)
 export MONO_IOMAP=all LANG=pt_BR.UTF-8 DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
 APP="$ROOT/src/bin/Debug/net48"
-PACKAGES="mono-complete mariadb-server mariadb-client xvfb xauth fonts-font-awesome gcc ca-certificates-mono"
+PACKAGES="mono-complete mariadb-server mariadb-client xvfb xauth fonts-font-awesome gcc ca-certificates-mono socat openssl"
 
 if ! dpkg -s $PACKAGES >/dev/null 2>&1; then
   apt-get update -qq
@@ -61,3 +61,37 @@ for db in veltatia gestornet; do mariadb --socket=/run/mysqld/mysqld.sock "$db" 
 
 dotnet build "$ROOT/src/ValviZa.vbproj" -nologo -v q
 [ -f "$APP/GestorNet.ini" ] || printf '[GestorNet]\r\nBDCliente=gestornet\r\n' > "$APP/GestorNet.ini"
+
+# The outside services: stubs/Servidor on 127.0.0.1:80, with socat's TLS in front of it on 443
+# under a certificate from a local CA that the system (and so Mono) trusts.
+export VALVIZA_STANDIN=/var/lib/valviza-standin
+NAMES="wsi.updates-server.example www.updates-server.example mailservice.example upload.uploadcare.com"
+grep -q "valviza stand-in" /etc/hosts || echo "127.0.0.1 $NAMES # valviza stand-in" >> /etc/hosts
+TLS=$VALVIZA_STANDIN/tls
+mkdir -p "$TLS"
+if [ ! -f "$TLS/server.pem" ]; then
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=ValviZa stand-in CA" \
+    -keyout "$TLS/ca.key" -out "$TLS/ca.crt" 2>/dev/null
+  openssl req -newkey rsa:2048 -nodes -subj "/CN=www.updates-server.example" -keyout "$TLS/server.key" -out "$TLS/server.csr" 2>/dev/null
+  printf 'subjectAltName=DNS:www.updates-server.example,DNS:upload.uploadcare.com\n' > "$TLS/san.ext"
+  openssl x509 -req -in "$TLS/server.csr" -CA "$TLS/ca.crt" -CAkey "$TLS/ca.key" -CAcreateserial -days 3650 \
+    -extfile "$TLS/san.ext" -out "$TLS/server.crt" 2>/dev/null
+  cat "$TLS/server.key" "$TLS/server.crt" > "$TLS/server.pem"
+  cp "$TLS/ca.crt" /usr/local/share/ca-certificates/valviza-standin.crt
+  update-ca-certificates >/dev/null 2>&1
+fi
+dotnet build "$ROOT/stubs/Servidor/Servidor.vbproj" -nologo -v q -o "$VALVIZA_STANDIN/bin" >/dev/null
+# The updates site: unrar.dll and mysqldump.exe are placeholders (unpacking uses SharpCompress, and
+# the Windows mysqldump's folder can't exist here); the product's archive holds this build.
+mkdir -p "$VALVIZA_STANDIN/Downs/DLLs" "$VALVIZA_STANDIN/Downs/App/mysqldump" "$VALVIZA_STANDIN/Downs/Executaveis/ValviZa"
+echo "stand-in for unrar.dll" > "$VALVIZA_STANDIN/Downs/DLLs/unrar.dll"
+echo "stand-in for mysqldump.exe" > "$VALVIZA_STANDIN/Downs/App/mysqldump/mysqldump.exe"
+cp "$APP/ValviZa.exe" "$APP/ValviZa.exe.config" "$VALVIZA_STANDIN/Downs/Executaveis/ValviZa/"
+listening() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
+if ! listening 80; then
+  (setsid mono "$VALVIZA_STANDIN/bin/Servidor.exe" "$VALVIZA_STANDIN" >>/var/log/valviza-standin.log 2>&1 &)
+fi
+if ! listening 443; then
+  (setsid socat "OPENSSL-LISTEN:443,reuseaddr,fork,cert=$TLS/server.pem,verify=0" TCP:127.0.0.1:80 >>/var/log/valviza-standin.log 2>&1 &)
+fi
+for _ in $(seq 30); do listening 80 && listening 443 && break; sleep 0.5; done

@@ -86,6 +86,8 @@ Public Class cDown
         Else
 
             Dim teste As New FileInfo(varArquivoDestino)
+            ' A failed download (the site lacks the file) leaves no file behind.
+            If teste.Exists = False Then Return False
             Dim fInfoLen = teste.Length
             ' A completed download of zero bytes still counts as failure.
             If fInfoLen = 0 Then

@@ -75,7 +75,7 @@ Module mSistema
 
     Private Sub DownloadCompleto(ByVal varArquivoRAR As String)
         Dim varCaminhoRAR As String = App_Path() & "\Atualizacoes\" & varArquivoRAR
-        Dim varArquivoExecutavel As String = varArquivoRAR.ToLower.Replace(".rar", ".exe")
+        Dim varArquivoExecutavel As String = varArquivoRAR.Replace(".rar", ".exe")
         If varArquivoRAR = "rar" Then varArquivoExecutavel = "exe"
         If File.Exists(App_Path() & "\Atualizacoes\" & varArquivoExecutavel) Then Kill(App_Path() & "\Atualizacoes\" & varArquivoExecutavel)
 
@@ -94,8 +94,9 @@ Module mSistema
         On Error GoTo 0
 
         If File.Exists(App_Path() & "\" & varArquivoExecutavel) Then
-            Process.Start(App_Path() & "\" & varArquivoExecutavel)
+            Process.Start(IO.Path.Combine(App_Path(), varArquivoExecutavel))
             Application.Exit()
+            End
         End If
     End Sub
 

@@ -6,6 +6,8 @@
 ''' </summary>
 Module Banco
     Public ReadOnly Pasta As String = ValviZa.Funcoes.App_Path()
+    ''' <summary>The stand-in server's data folder (setup.sh).</summary>
+    Public ReadOnly Servidor As String = If(Environment.GetEnvironmentVariable("VALVIZA_STANDIN"), "/var/lib/valviza-standin")
 
     Public Function Conexao(Optional ByVal varBanco As String = "") As MySql.Data.MySqlClient.MySqlConnection
         Dim vCon As New MySql.Data.MySqlClient.MySqlConnection("Server=localhost;User Id=<DB_USER>;Password=<DB_PASSWORD>;SslMode=Disabled;Database=" & varBanco)
