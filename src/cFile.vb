@@ -2,9 +2,9 @@ Imports System.IO
 Public Class cFile
     Public Shared Function GravaTXT(ByVal varArquivoTXT As String, ByVal varLinhaTXT As String, Optional varOutput As Boolean = False, Optional varCriarPasta As Boolean = False) As Boolean
         Dim vArquivotxt As String
-        ' A path with no "\\" and no ':' is taken as relative to App_Path. Example: "Logs\a.txt"
-        ' becomes App_Path & "\Logs\a.txt".
-        If InStr(varArquivoTXT, "\\") = 0 And InStr(varArquivoTXT, ":") = 0 Then
+        ' A path with no "\\", no ':' and no leading '/' is taken as relative to App_Path. Example:
+        ' "Logs\a.txt" becomes App_Path & "\Logs\a.txt".
+        If InStr(varArquivoTXT, "\\") = 0 And InStr(varArquivoTXT, ":") = 0 And Not varArquivoTXT.StartsWith("/") Then
             vArquivotxt = Funcoes.App_Path() & "\" & varArquivoTXT
         Else
             vArquivotxt = varArquivoTXT

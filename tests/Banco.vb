@@ -38,3 +38,46 @@ Module Banco
         Return New ValviZa.cBancoDados(Nothing)
     End Function
 End Module
+
+''' <summary>The program's own start: the splash steps run until fPrincipal shows.</summary>
+Module Programa
+    Public Function Espera(ByVal varCondicao As Func(Of Boolean), ByVal varSegundos As Integer) As Boolean
+        Dim vFim As Date = Date.Now.AddSeconds(varSegundos)
+        Do Until varCondicao() OrElse Date.Now > vFim
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return varCondicao()
+    End Function
+
+    ''' <summary>
+    ''' Shows fSplash as the program does and returns fPrincipal once it is visible, with its own
+    ''' timer stopped so that each test runs the passes it wants. Step 0 (the single-copy mutex)
+    ''' runs only when asked, since a second copy in one process would find the first one's mutex.
+    ''' </summary>
+    Public Function AbrePrincipal(Optional ByVal varPasso0 As Boolean = False) As ValviZa.fPrincipal
+        ValviZa.vgADOComLoc = Nothing
+        ValviZa.vgADOComWeb = Nothing
+        ValviZa.vgNTerminal = ""
+        ValviZa.vgVersaoNome = "ValviZaTestes"
+        ValviZa.vgVersaoBuild = "1.0.09.c"
+        Dim vSplash As New ValviZa.fSplash()
+        If Not varPasso0 Then GetType(ValviZa.fSplash).GetField("varLoop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(vSplash, 1)
+        vSplash.Show()
+        Dim vPrincipal As ValviZa.fPrincipal = Nothing
+        Assert.True(Espera(Function()
+                               vPrincipal = Application.OpenForms.OfType(Of ValviZa.fPrincipal).FirstOrDefault()
+                               Return vPrincipal IsNot Nothing AndAlso vPrincipal.Visible
+                           End Function, 120), "fPrincipal não abriu")
+        vPrincipal.Timer1.Enabled = False
+        vSplash.Dispose()
+        Return vPrincipal
+    End Function
+
+    ''' <summary>One pass of fPrincipal's timer.</summary>
+    Public Sub Passo(ByVal varPrincipal As ValviZa.fPrincipal)
+        GetType(ValviZa.fPrincipal).GetMethod("Timer1_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(varPrincipal, {Nothing, EventArgs.Empty})
+        varPrincipal.Timer1.Enabled = False
+    End Sub
+End Module

@@ -1,14 +1,6 @@
 ''' <summary>Jobs 4, 5 and 6 and the outside calls of the backups, through the stand-in server.</summary>
 Public Class ServicosTests
 
-    Private Shared Function Espera(ByVal varCondicao As Func(Of Boolean), ByVal varSegundos As Integer) As Boolean
-        Dim vFim As Date = Date.Now.AddSeconds(varSegundos)
-        Do Until varCondicao() OrElse Date.Now > vFim
-            Threading.Thread.Sleep(100)
-        Loop
-        Return varCondicao()
-    End Function
-
     <Fact>
     Public Sub Atualizacao_SoComOutraVersao_BaixaDescompactaECopia()
         ' A product of the test's own, whose "exe" is not a program, so the run stops short of the

@@ -16,13 +16,18 @@ Module Servidor
         Console.WriteLine("Servidor: " & Dados)
         Do
             Dim vContexto = vOuvinte.GetContext()
-            Try
-                Atende(vContexto)
-            Catch ex As Exception
-                Console.WriteLine(ex.ToString())
-                Responde(vContexto, 500, "text/plain", ex.Message)
-            End Try
+            Threading.Tasks.Task.Run(Sub() Trata(vContexto))
         Loop
+    End Sub
+
+    ''' <summary>Each request on its own task, so one that never ends its body holds up no other.</summary>
+    Private Sub Trata(ByVal vContexto As HttpListenerContext)
+        Try
+            Atende(vContexto)
+        Catch ex As Exception
+            Console.WriteLine(ex.ToString())
+            Responde(vContexto, 500, "text/plain", ex.Message)
+        End Try
     End Sub
 
     Private Sub Atende(ByVal vContexto As HttpListenerContext)
@@ -81,7 +86,9 @@ Module Servidor
         ElseIf vNome.StartsWith("Login") Then
             Dim vLinha As String = String.Join(vbTab, {Date.Now.ToString("s"), vCampo("CNPJ"), vCampo("NTerminal"), vCampo("UsuarioLogin"),
                                                          vCampo("SistemaNome"), vCampo("SistemaVersao"), vCampo("ChaveCripto"), vCampo("vTexto")})
-            File.AppendAllText(Path.Combine(Dados, "logins.txt"), vLinha & vbLf)
+            SyncLock Dados
+                File.AppendAllText(Path.Combine(Dados, "logins.txt"), vLinha & vbLf)
+            End SyncLock
             vResultado = "OK"
         Else
             Throw New InvalidOperationException("Operação desconhecida: " & vNome)
