@@ -149,8 +149,9 @@ Public Class fPrincipal
 
         AddLogTXT(" -> Modo Brigdge : " & varModoBridge)
 
-        ' In backup mode the form starts hidden, showing only in the tray.
-        If varModoBackUp = "1" Then Minimizar()
+        ' In backup mode the form starts hidden, showing only in the tray. Hiding waits until the
+        ' form is shown, since Show makes it visible again after Load.
+        If varModoBackUp = "1" Then BeginInvoke(New MethodInvoker(AddressOf Minimizar))
 
         lblVersaoBuild.Text = vgVersaoBuild
     End Sub
@@ -1202,7 +1203,7 @@ Public Class fPrincipal
             cBancoDados.MySql_Backup(varDestinoArq, varServer, varUser, varSenha, "mysql", varTable, "", False)
             varTable = "tables_priv"
             cBancoDados.MySql_Backup(varDestinoArq, varServer, varUser, varSenha, "mysql", varTable, "", False)
-            varTable = "column_priv"
+            varTable = "columns_priv"
             cBancoDados.MySql_Backup(varDestinoArq, varServer, varUser, varSenha, "mysql", varTable, "", False)
             varTable = "procs_priv"
             cBancoDados.MySql_Backup(varDestinoArq, varServer, varUser, varSenha, "mysql", varTable, "", False)

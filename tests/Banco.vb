@@ -51,7 +51,7 @@ Module Programa
     End Function
 
     ''' <summary>
-    ''' Shows fSplash as the program does and returns fPrincipal once it is visible, with its own
+    ''' Shows fSplash as the program does and returns fPrincipal once it is loaded, with its own
     ''' timer stopped so that each test runs the passes it wants. Step 0 (the single-copy mutex)
     ''' runs only when asked, since a second copy in one process would find the first one's mutex.
     ''' </summary>
@@ -65,9 +65,10 @@ Module Programa
         If Not varPasso0 Then GetType(ValviZa.fSplash).GetField("varLoop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(vSplash, 1)
         vSplash.Show()
         Dim vPrincipal As ValviZa.fPrincipal = Nothing
+        ' Step 4 shows fPrincipal, which ModoBackup 1 hides to the tray, and then hides the splash.
         Assert.True(Espera(Function()
                                vPrincipal = Application.OpenForms.OfType(Of ValviZa.fPrincipal).FirstOrDefault()
-                               Return vPrincipal IsNot Nothing AndAlso vPrincipal.Visible
+                               Return vPrincipal IsNot Nothing AndAlso Not vSplash.Visible
                            End Function, 120), "fPrincipal não abriu")
         vPrincipal.Timer1.Enabled = False
         vSplash.Dispose()

@@ -8,6 +8,7 @@ Public Class InicioTests
         EscreveIni("ValviZa", "ModoBackup=0", "BDCliente=valviza_inicio")
         Dim vPrincipal = AbrePrincipal(True)
         Try
+            Assert.True(vPrincipal.Visible)
             Assert.Equal(ConnectionState.Open, ValviZa.vgADOComLoc.vADOComLoc.State)
             Assert.False(vPrincipal.LblValviZaINI.Visible)
             Assert.Equal("000001", vPrincipal.lblEmpresa.Text)

@@ -130,7 +130,7 @@ Public Class PonteTests
             Passo(vPrincipal)
             Assert.Equal(1L, Executa(Loc, "select count(*) from produtos where Id = 3"))
             Assert.False(vPrincipal.LblInicio.Visible)
-            Assert.Contains("Baixando", File.ReadAllText(Path.Combine(Pasta, "Logs", "Log-" & Format(Date.Now, "yyyyMMdd") & ".TXT")))
+            Assert.Contains("Incluindo produtos.. 3", File.ReadAllText(Path.Combine(Pasta, "Logs", "Log-" & Format(Date.Now, "yyyyMMdd") & ".TXT")))
         Finally
             vPrincipal.Dispose()
         End Try

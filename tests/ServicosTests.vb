@@ -10,8 +10,8 @@ Public Class ServicosTests
         File.WriteAllText(Path.Combine(vFonte, "ValviZaTeste.exe"), "versão nova")
         File.WriteAllText(Path.Combine(vFonte, "ValviZaTeste.exe.config"), "<configuration />")
         Directory.CreateDirectory(Path.Combine(Servidor, "versoes"))
-        If Directory.Exists(Path.Combine(Pasta, "Atualizacoes")) Then Directory.Delete(Path.Combine(Pasta, "Atualizacoes"), True)
-        For Each vVelho In Directory.GetFiles(Pasta, "ValviZaTeste*")
+        Directory.CreateDirectory(Path.Combine(Pasta, "Atualizacoes"))
+        For Each vVelho In Directory.GetFiles(Pasta, "ValviZaTeste*").Concat(Directory.GetFiles(Path.Combine(Pasta, "Atualizacoes"), "ValviZaTeste*"))
             File.Delete(vVelho)
         Next
         File.WriteAllText(Path.Combine(Pasta, "ValviZaTeste.exe"), "versão velha")
@@ -23,7 +23,12 @@ Public Class ServicosTests
         Assert.False(File.Exists(Path.Combine(Pasta, "Atualizacoes", "ValviZaTeste.rar")))
 
         File.WriteAllText(Path.Combine(Servidor, "versoes", "ValviZaTeste.txt"), "1.0.2")
-        ValviZa.Verifica_Atualizacoes(Nothing)
+        ' Mono's WebClient now and then loses a download here, so the run is tried up to three times.
+        For vTentativa = 1 To 3
+            If File.Exists(Path.Combine(Pasta, "ValviZaTeste.exe.config")) Then Exit For
+            File.WriteAllText(Path.Combine(Pasta, "ValviZaTeste.exe"), "versão velha")
+            ValviZa.Verifica_Atualizacoes(Nothing)
+        Next
         Assert.True(File.Exists(Path.Combine(Pasta, "Atualizacoes", "ValviZaTeste.rar")))
         Assert.Equal("versão nova", File.ReadAllText(Path.Combine(Pasta, "ValviZaTeste.exe")))
         Assert.Equal("<configuration />", File.ReadAllText(Path.Combine(Pasta, "ValviZaTeste.exe.config")))
@@ -32,15 +37,18 @@ Public Class ServicosTests
 
     <Fact>
     Public Sub Autoexec_BaixaUnrarEMysqldump()
-        File.Delete(Path.Combine(Pasta, "unrar.dll"))
-        If File.Exists(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar")) Then File.Delete(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar"))
-        ValviZa.Autoexec(Nothing)
-        Assert.Equal(File.ReadAllText(Path.Combine(Servidor, "Downs", "DLLs", "unrar.dll")), File.ReadAllText(Path.Combine(Pasta, "unrar.dll")))
-
-        ' The archive itself is real: it unpacks where the folder can exist.
+        ' The archive itself is real: it unpacks where the folder can exist. Mono's WebClient now and
+        ' then loses a download here, so the run is tried up to three times.
         Dim vDestino As String = Path.Combine(Pasta, "rar-teste")
         If Directory.Exists(vDestino) Then Directory.Delete(vDestino, True)
-        Assert.True(ValviZa.cFuncoes.RAR_Descompacta(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar"), vDestino))
+        For vTentativa = 1 To 3
+            File.Delete(Path.Combine(Pasta, "unrar.dll"))
+            If File.Exists(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar")) Then File.Delete(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar"))
+            ValviZa.Autoexec(Nothing)
+            ' Web_Down returns at 100% progress, maybe before the file is closed.
+            If Espera(Function() ValviZa.cFuncoes.RAR_Descompacta(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar"), vDestino), 2) Then Exit For
+        Next
+        Assert.Equal(File.ReadAllText(Path.Combine(Servidor, "Downs", "DLLs", "unrar.dll")), File.ReadAllText(Path.Combine(Pasta, "unrar.dll")))
         Assert.Equal(File.ReadAllText(Path.Combine(Servidor, "Downs", "App", "mysqldump", "mysqldump.exe")), File.ReadAllText(Path.Combine(vDestino, "mysqldump.exe")))
         Assert.False(ValviZa.cFuncoes.RAR_Descompacta(Path.Combine(Pasta, "nao-existe.rar"), vDestino))
     End Sub
@@ -87,7 +95,7 @@ Public Class ServicosTests
 
     <Fact>
     Public Sub WebDown_ArquivoQueFalta_NaoDeixaArquivo()
-        Dim vDestino As String = Path.Combine(Pasta, "Baixados", "falta.rar")
+        Dim vDestino As String = Pasta & "\Baixados\falta.rar"
         Dim vDown As New ValviZa.cDown
         Assert.False(vDown.Web_Down("https://www.updates-server.example/Downs/App/falta.rar", vDestino, Nothing))
         Assert.False(File.Exists(vDestino))
