@@ -118,7 +118,7 @@ Public Class cBancoDados
             vRow = vDataSet.Rows(0)
             vIDNew = False
             vRowNew = vRowRet.Existe
-            vRowID = CLng(vRow("Id"))
+            If vDataSet.Columns.Contains("Id") Then vRowID = CLng(vRow("Id"))
         ElseIf varWhere IsNot Nothing Then
             vRow = vDataSet.NewRow()
             vDataSet.Rows.Add(vRow)

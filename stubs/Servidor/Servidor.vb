@@ -136,6 +136,8 @@ Module Servidor
     Private Sub Responde(ByVal vContexto As HttpListenerContext, ByVal varStatus As Integer, ByVal varTipo As String, ByVal varCorpo As Object)
         Dim vDados As Byte() = If(TypeOf varCorpo Is Byte(), varCorpo, Encoding.UTF8.GetBytes(CStr(varCorpo)))
         vContexto.Response.StatusCode = varStatus
+        ' Connection: close, so that no client reuses a connection that the listener later drops.
+        vContexto.Response.KeepAlive = False
         vContexto.Response.ContentType = varTipo
         vContexto.Response.ContentLength64 = vDados.Length
         vContexto.Response.OutputStream.Write(vDados, 0, vDados.Length)
