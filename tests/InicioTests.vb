@@ -33,4 +33,23 @@ Public Class InicioTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Inventario_DoMesPassado_NoPrimeiroPasso()
+        NovoBanco("valviza_inventario")
+        EscreveIni("ValviZa", "ModoBackup=0", "GeraInventario=1", "BDCliente=valviza_inventario")
+        Dim vPrincipal = AbrePrincipal()
+        Try
+            Passo(vPrincipal)
+            Assert.Contains("** Gerando invetário : ", vPrincipal.txtLog.Text)
+            Executa("valviza_inventario", "insert into produtos_inventario (CodigoLoja, DataInventario, Fechado) values ('000001', '" &
+                    Format(Date.Now.AddMonths(-1), "yyyy-MM-28") & "', 'A')")
+            vPrincipal.txtLog.Text = ""
+            GetType(ValviZa.fPrincipal).GetField("varProximoLogin", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(vPrincipal, Date.Now.AddDays(-1))
+            Passo(vPrincipal)
+            Assert.Contains("Invetário de : " & Format(Date.Now.AddMonths(-1), "yyyyMM") & " já gerado.", vPrincipal.txtLog.Text)
+        Finally
+            vPrincipal.Dispose()
+        End Try
+    End Sub
+
 End Class
