@@ -147,14 +147,14 @@ Public Class cBancoDados
                     If vColuna.ColumnName.ToLower = "id" Then Continue For
                     If vIDNew Then
                         If IsDBNull(vRow(vColuna)) Then Continue For
-                    ElseIf vRow.RowState <> DataRowState.Added AndAlso Equals(vRow(vColuna, DataRowVersion.Original), vRow(vColuna)) Then
+                    ElseIf Equals(vRow(vColuna, DataRowVersion.Original), vRow(vColuna)) Then
                         Continue For
                     End If
                     vCampos.Add(vColuna.ColumnName)
                     vCmd.Parameters.AddWithValue("@p" & vCampos.Count, vRow(vColuna))
                 Next
                 If vIDNew Then
-                    vCmd.CommandText = "insert into " & vTabela & " (`" & String.Join("`, `", vCampos) & "`) values (" &
+                    vCmd.CommandText = "insert into " & vTabela & " (" & String.Join(", ", vCampos.Select(Function(c) "`" & c & "`")) & ") values (" &
                         String.Join(", ", vCampos.Select(Function(c, i) "@p" & (i + 1))) & ")"
                 ElseIf vCampos.Count > 0 Then
                     vCmd.CommandText = "update " & vTabela & " set " &
