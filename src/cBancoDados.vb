@@ -131,8 +131,8 @@ Public Class cBancoDados
     End Function
 
     ''' <summary>
-    ''' Saves the row of the last FindRow: a new row is inserted, an existing one updated by Id in
-    ''' the columns that changed. False, with vMessage, on failure.
+    ''' Saves the row of the last FindRow: a new row is inserted, with its Id when it holds one, an
+    ''' existing one updated by Id in the columns that changed. False, with vMessage, on failure.
     ''' </summary>
     Public Function UpdateRow(Optional ByVal varRow As DataRow = Nothing) As Boolean
         If IsNothing(vRow) Then
@@ -144,7 +144,7 @@ Public Class cBancoDados
             Using vCmd As New MySql.Data.MySqlClient.MySqlCommand() With {.Connection = vADOComLoc}
                 Dim vCampos As New List(Of String)
                 For Each vColuna As DataColumn In vDataSet.Columns
-                    If vColuna.ColumnName.ToLower = "id" Then Continue For
+                    If vColuna.ColumnName.ToLower = "id" AndAlso Not vIDNew Then Continue For
                     If vIDNew Then
                         If IsDBNull(vRow(vColuna)) Then Continue For
                     ElseIf Equals(vRow(vColuna, DataRowVersion.Original), vRow(vColuna)) Then

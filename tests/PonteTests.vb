@@ -26,7 +26,8 @@ Public Class PonteTests
         Try
             Executa(Loc, "insert into produtos (Id, CodigoProduto, PrecoVenda, UCusto_NotaFiscalGeral, EstQuantidade_000001, KeyDate) values (1, '000001', 10, 5, 7, now())")
             Executa(Web, "insert into produtos (Id, CodigoProduto, PrecoVenda, UCusto_NotaFiscalGeral, EstQuantidade_000001, KeyDate) values " &
-                    "(1, '000001', 9, 4, 1, now() - interval 1 hour), (5, '000005', 20, 8, 3, now()), (6, null, 1, 1, 1, now())")
+                    "(1, '000001', 9, 4, 1, now() - interval 1 hour), (5, '000005', 20, 8, 3, now()), (6, null, 1, 1, 1, now()), " &
+                    "(20, '000020', 2, 6, 12, now() - interval 1 minute)")
             Executa(Loc, "insert into produtos_precos (BigKey, CodigoProduto, PrecoVenda, DataAlteracao) values ('K-LOC', '000001', 10, now())")
             Executa(Web, "insert into produtos_precos (BigKey, CodigoProduto, PrecoVenda, DataAlteracao) values ('K-WEB', '000005', 20, now()), ('K-ANT', '000005', 19, now() - interval 3 day)")
 
@@ -38,6 +39,16 @@ Public Class PonteTests
             Assert.Equal(0L, Executa(Loc, "select count(*) from produtos where Id = 6"))
             Assert.Equal("K-LOC,K-WEB", Executa(Web, "select group_concat(BigKey order by BigKey) from produtos_precos where BigKey <> 'K-ANT'"))
             Assert.Equal("K-LOC,K-WEB", Executa(Loc, "select group_concat(BigKey order by BigKey) from produtos_precos"))
+
+            ' The pass above stopped at product 6; the next one copies 20 down under its web Id, and
+            ' the one after must not send its empty cost and stock back up.
+            Dim vLog As String = Path.Combine(Pasta, "Logs", "Log-" & Format(Date.Now, "yyyyMMdd") & ".TXT")
+            Dim vInicio As Integer = File.ReadAllText(vLog).Length
+            Passo(vPrincipal)
+            Passo(vPrincipal)
+            Assert.Equal("000020", Executa(Loc, "select CodigoProduto from produtos where Id = 20"))
+            'XX Assert.DoesNotContain("Diferença de ID's", File.ReadAllText(vLog).Substring(vInicio))
+            Assert.Equal("6.0000|12.000", Executa(Web, "select concat_ws('|', UCusto_NotaFiscalGeral, EstQuantidade_000001) from produtos where Id = 20"))
         Finally
             vPrincipal.Dispose()
         End Try
