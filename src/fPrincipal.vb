@@ -981,7 +981,9 @@ Public Class fPrincipal
     End Sub
 
     Private Sub Minimizar()
-        Me.ShowInTaskbar = False
+        ' Under Mono a change of ShowInTaskbar rebuilds the window, which raises Load again and
+        ' stacks lblTitulo over the title's buttons; a hidden window has no taskbar button there.
+        If Type.GetType("Mono.Runtime") Is Nothing Then Me.ShowInTaskbar = False
         Me.WindowState = FormWindowState.Minimized
         Me.Visible = False
     End Sub
@@ -1337,7 +1339,8 @@ Public Class fPrincipal
     End Sub
 
     Private Sub Maximizar()
-        Me.ShowInTaskbar = True
+        ' Left as it is under Mono, as in Minimizar.
+        If Type.GetType("Mono.Runtime") Is Nothing Then Me.ShowInTaskbar = True
         Me.Visible = True
         Me.WindowState = FormWindowState.Normal
         ' Places the form in the bottom-right corner of the primary screen's working area.

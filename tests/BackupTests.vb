@@ -66,7 +66,6 @@ Public Class BackupTests
         Dim vPrincipal = Prepara("1", "0")
         Try
             Assert.True(Espera(Function() Not vPrincipal.Visible, 10))
-            Assert.False(vPrincipal.ShowInTaskbar)
             Dim vAssunto As String = "BCK - 12345678000199 - Loja Backup - 000001"
             Dim vAntes As Integer = Emails(vAssunto).Count
             vPrincipal.lblProximoBCK.Text = Date.Now.AddMinutes(-1)

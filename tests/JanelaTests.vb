@@ -22,19 +22,20 @@ Public Class JanelaTests
             vPrincipal.btnMenuH.PerformClick()
             Assert.Equal(vPagina, vPrincipal.PN_Tab1.SelectedIndex)
 
+            Dim vTitulo As IntPtr = vPrincipal.lblTitulo.Handle
             vPrincipal.btnMin.PerformClick()
             Assert.False(vPrincipal.Visible)
-            Assert.False(vPrincipal.ShowInTaskbar)
             Chama(vPrincipal, "NotifyIcon1_MouseClick", vPrincipal.NotifyIcon1, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
             Assert.False(vPrincipal.Visible)
             Chama(vPrincipal, "NotifyIcon1_MouseClick", vPrincipal.NotifyIcon1, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
-            Assert.True(vPrincipal.Visible)
+            NoCanto(vPrincipal)
+            ' Load ran once, and the title's windows were not rebuilt (a rebuild stacks lblTitulo
+            ' over ☰ and –).
+            Assert.Single(Text.RegularExpressions.Regex.Matches(vPrincipal.txtLog.Text, "-> Modo Brigdge"))
+            Assert.Equal(vTitulo, vPrincipal.lblTitulo.Handle)
             vPrincipal.btnMin.PerformClick()
             vPrincipal.LogsToolStripMenuItem.PerformClick()
-            Assert.True(vPrincipal.Visible)
-            Assert.True(vPrincipal.ShowInTaskbar)
-            Dim vArea As Rectangle = Screen.PrimaryScreen.WorkingArea
-            Assert.Equal(New Point(vArea.Width - vPrincipal.Width, vArea.Height - vPrincipal.Height), vPrincipal.Location)
+            NoCanto(vPrincipal)
 
             ' The log keeps its last 500 characters and shows the end.
             For I = 1 To 40
@@ -43,6 +44,33 @@ Public Class JanelaTests
             Assert.Equal(500, vPrincipal.txtLog.Text.Length)
             Assert.EndsWith("linha 40" & vbCrLf, vPrincipal.txtLog.Text)
             Assert.Equal(500, vPrincipal.txtLog.SelectionStart)
+        Finally
+            vPrincipal.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>After the message loop has run, the window shows at the bottom right of the working area.</summary>
+    Private Shared Sub NoCanto(ByVal varPrincipal As ValviZa.fPrincipal)
+        Espera(Function() False, 1)
+        Assert.True(varPrincipal.Visible)
+        Dim vArea As Rectangle = Screen.PrimaryScreen.WorkingArea
+        Assert.Equal(New Point(vArea.Width - varPrincipal.Width, vArea.Height - varPrincipal.Height), varPrincipal.Location)
+    End Sub
+
+    <Fact>
+    Public Sub ModoBackup_BandejaELogsMostramAJanela()
+        NovoBanco("valviza_janela")
+        EscreveIni("ValviZa", "ModoBackup=1", "BDCliente=valviza_janela")
+        Dim vPrincipal = AbrePrincipal()
+        Try
+            Assert.True(Espera(Function() Not vPrincipal.Visible, 10))
+            Dim vProximo As String = vPrincipal.lblProximoBCK.Text
+            Chama(vPrincipal, "NotifyIcon1_MouseClick", vPrincipal.NotifyIcon1, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+            NoCanto(vPrincipal)
+            vPrincipal.btnMin.PerformClick()
+            vPrincipal.LogsToolStripMenuItem.PerformClick()
+            NoCanto(vPrincipal)
+            Assert.Equal(vProximo, vPrincipal.lblProximoBCK.Text)
         Finally
             vPrincipal.Dispose()
         End Try
