@@ -1353,6 +1353,8 @@ Public Class fPrincipal
         ' The default button is No, so pressing Enter does not close the application.
         varResposta = MsgBox("Confirma encerrar a execução do aplicativo SYNC?", vbQuestion + vbYesNo + vbDefaultButton2, "Confirmação")
         If varResposta = vbYes Then
+            ' As in btnFechar: under Mono, End without Application.Exit leaves the process running.
+            Application.Exit()
             Dispose()
             End
         End If
