@@ -83,9 +83,11 @@ fi
 dotnet build "$ROOT/stubs/Servidor/Servidor.vbproj" -nologo -v q -o "$VALVIZA_STANDIN/bin" >/dev/null
 # The updates site: unrar.dll and mysqldump.exe are placeholders (unpacking uses SharpCompress, and
 # the Windows mysqldump's folder can't exist here); the product's archive holds this build.
+# Like the real files, each is larger than a FileStream's 4 KiB buffer: WebClient reports 100%
+# before it closes the file, and Web_Down deletes a file that is still empty then.
 mkdir -p "$VALVIZA_STANDIN/Downs/DLLs" "$VALVIZA_STANDIN/Downs/App/mysqldump" "$VALVIZA_STANDIN/Downs/Executaveis/ValviZa"
-echo "stand-in for unrar.dll" > "$VALVIZA_STANDIN/Downs/DLLs/unrar.dll"
-echo "stand-in for mysqldump.exe" > "$VALVIZA_STANDIN/Downs/App/mysqldump/mysqldump.exe"
+head -c 65536 <(yes "stand-in for unrar.dll") > "$VALVIZA_STANDIN/Downs/DLLs/unrar.dll"
+head -c 65536 <(yes "stand-in for mysqldump.exe") > "$VALVIZA_STANDIN/Downs/App/mysqldump/mysqldump.exe"
 cp "$APP/ValviZa.exe" "$APP/ValviZa.exe.config" "$VALVIZA_STANDIN/Downs/Executaveis/ValviZa/"
 listening() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 if ! listening 80; then

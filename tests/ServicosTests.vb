@@ -37,8 +37,8 @@ Public Class ServicosTests
 
     <Fact>
     Public Sub Autoexec_BaixaUnrarEMysqldump()
-        ' The archive itself is real: it unpacks where the folder can exist. Mono's WebClient now and
-        ' then loses a download here, so the run is tried up to three times.
+        ' The archive itself is real: it unpacks where the folder can exist. The program tries a lost
+        ' download again at its next start; here the run is tried up to three times while either file is missing.
         Dim vDestino As String = Path.Combine(Pasta, "rar-teste")
         If Directory.Exists(vDestino) Then Directory.Delete(vDestino, True)
         For vTentativa = 1 To 3
@@ -46,7 +46,7 @@ Public Class ServicosTests
             If File.Exists(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar")) Then File.Delete(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar"))
             ValviZa.Autoexec(Nothing)
             ' Web_Down returns at 100% progress, maybe before the file is closed.
-            If Espera(Function() ValviZa.cFuncoes.RAR_Descompacta(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar"), vDestino), 2) Then Exit For
+            If Espera(Function() File.Exists(Path.Combine(Pasta, "unrar.dll")) AndAlso ValviZa.cFuncoes.RAR_Descompacta(Path.Combine(Pasta, "Atualizacoes", "mysqldump.rar"), vDestino), 2) Then Exit For
         Next
         Assert.Equal(File.ReadAllText(Path.Combine(Servidor, "Downs", "DLLs", "unrar.dll")), File.ReadAllText(Path.Combine(Pasta, "unrar.dll")))
         Assert.Equal(File.ReadAllText(Path.Combine(Servidor, "Downs", "App", "mysqldump", "mysqldump.exe")), File.ReadAllText(Path.Combine(vDestino, "mysqldump.exe")))
