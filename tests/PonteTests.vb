@@ -47,7 +47,7 @@ Public Class PonteTests
             Passo(vPrincipal)
             Passo(vPrincipal)
             Assert.Equal("000020", Executa(Loc, "select CodigoProduto from produtos where Id = 20"))
-            'XX Assert.DoesNotContain("Diferença de ID's", File.ReadAllText(vLog).Substring(vInicio))
+            Assert.DoesNotContain("Diferença de ID's", File.ReadAllText(vLog).Substring(vInicio))
             Assert.Equal("6.0000|12.000", Executa(Web, "select concat_ws('|', UCusto_NotaFiscalGeral, EstQuantidade_000001) from produtos where Id = 20"))
         Finally
             vPrincipal.Dispose()
