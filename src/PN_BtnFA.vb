@@ -459,11 +459,10 @@ Public Class PN_BtnFA
                     For i As Integer = 0 To vParent.Controls.Count - 1
                         If TypeOf vParent.Controls(i) Is PN_BtnFA Then
                             Dim vChkBtn As PN_BtnFA = vParent.Controls(i)
-                            ' Siblings are told apart by Name, not by reference, so a sibling
-                            ' sharing this Name is left checked. Siblings with PN_IsCheck off are
-                            ' unchecked too. Unchecking a sibling does not cascade, because the
-                            ' False branch never loops.
-                            If Not (vChkBtn.Name = MyBase.Name) Then
+                            ' Siblings are told apart by reference, so buttons without a Name are
+                            ' unchecked too, as are siblings with PN_IsCheck off. Unchecking a
+                            ' sibling does not cascade, because the False branch never loops.
+                            If vChkBtn IsNot Me Then
                                 vChkBtn.PN_Checked = False
                             End If
                         End If
@@ -514,12 +513,15 @@ Public Class PN_BtnFA
     End Sub
 
     ''' <summary>
-    ''' Disabling greys the button and enabling restores the saved colour. The colour is saved only
-    ''' if none is stored yet, so a repeated disable cannot store Silver as the original.
+    ''' Disabling greys the button and enabling restores the saved colour, or the checked colour
+    ''' while the button is checked. The colour is saved only if none is stored yet, so a repeated
+    ''' disable cannot store Silver as the original.
     ''' </summary>
     Private Sub PN_BtnFA_EnabledChanged(sender As Object, e As EventArgs) Handles Me.EnabledChanged
         If Me.Enabled Then
-            If Not Me.vBackColorOrigem = Nothing Then
+            If Me.vChecked And Not (Me.vChkColorChecked = Nothing) Then
+                Me.BackColor = vChkColorChecked
+            ElseIf Not Me.vBackColorOrigem = Nothing Then
                 Me.BackColor = vBackColorOrigem
             End If
 

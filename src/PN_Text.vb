@@ -200,10 +200,11 @@ Public Class PN_Text
 
     Private Sub txtPN_LostFocus(sender As Object, e As EventArgs) Handles txtPN.LostFocus
         If vTextFormato = TextFormato.PMoeda Then txtPN.Text = cFormat.Moeda(txtPN.Text, "", -1)
-        ' When both values are numeric, the previous value is reformatted with one zero digit per
-        ' character of the current text, so a value that only differs in leading zeros does not
-        ' count as a change (previous "7", current "007" gives "007").
-        If IsNumeric(txtPN.Text) And IsNumeric(vTextAnterior) Then
+        ' When both values are whole numbers written in digits only, the previous value is
+        ' reformatted with one zero digit per character of the current text, so a value that only
+        ' differs in leading zeros does not count as a change (previous "7", current "007" gives
+        ' "007"). Values with separators or decimals are compared as they are written.
+        If IsNumeric(txtPN.Text) And IsNumeric(vTextAnterior) And (txtPN.Text & vTextAnterior).All(AddressOf Char.IsDigit) Then
             Dim stTemp As String = String.Join("", Enumerable.Repeat("0", txtPN.Text.Length))
             vTextAnterior = Format(CDbl(vTextAnterior) * 1, stTemp)
         End If

@@ -139,7 +139,10 @@ Public Class cBDEstoque
                 If dtMov.Rows(iM).Item("CodigoHistorico").ToString = "NFCompras" Then
                     Dim varTotCompra As Double = CDbl(dtMov.Rows(iM).Item("TotCusto").ToString)
                     Dim varQtdCompra As Double = CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
-                    varCusto = CDbl(Format((varSaldoFinal * varCusto + varTotCompra) / (varQtdCompra + varSaldoFinal), "0.000"))
+                    ' A purchase that brings the balance to zero has no average; the cost stays.
+                    If varQtdCompra + varSaldoFinal <> 0 Then
+                        varCusto = CDbl(Format((varSaldoFinal * varCusto + varTotCompra) / (varQtdCompra + varSaldoFinal), "0.000"))
+                    End If
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "E" Then
                     varSaldoFinal = varSaldoFinal + CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
@@ -331,7 +334,6 @@ Public Class cBDEstoque
                 If dtMov.Rows(iMov).Item("TipoES").ToString = "C" Then
                     varSaldo = CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString) * 1
                     If CDbl(dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString) * 1 <> varSaldo Then
-                        varSaldo = CDbl(dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString) * 1
                         varLogTexto = "Dif. em Mov-C encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                         varLogTexto = varLogTexto & " : (err) " & dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString
                         varLogTexto = varLogTexto & " ---> (corr) " & varSaldo

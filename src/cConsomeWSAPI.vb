@@ -226,7 +226,9 @@ Public Class cConsomeWSAPI
         For i As Integer = 0 To vJSon.vJSonList.Count - 1
             Dim varCampo As cJSon.JCampo
             varCampo = vJSon.vJSonList(i)
-            conteudoBuilder.Append(varCampo.Campo & "=" & varCampo.Valor)
+            ' Form fields are joined by "&", each name and value escaped.
+            If i > 0 Then conteudoBuilder.Append("&")
+            conteudoBuilder.Append(Uri.EscapeDataString(varCampo.Campo) & "=" & Uri.EscapeDataString(varCampo.Valor))
 
         Next
         Dim informacao() As Byte = Encoding.UTF8.GetBytes(conteudoBuilder.ToString())

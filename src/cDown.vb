@@ -24,9 +24,9 @@ Public Class cDown
 
         varArquivo = varArquivoDestino
         ' Keeps the text after the last backslash, e.g. "C:\a\b\f.zip" gives "f.zip" and the
-        ' directory "C:\a\b\". Names longer than 100 characters are cut.
+        ' directory "C:\a\b\".
         Do While InStr(varArquivo, "\") <> 0
-            varArquivo = Mid(varArquivo, InStr(varArquivo, "\") + 1, 100)
+            varArquivo = Mid(varArquivo, InStr(varArquivo, "\") + 1)
         Loop
 
         httpClient = New WebClient
@@ -117,7 +117,7 @@ Public Class cDown
     Function Web_DownSync(varArquivoDown As String, varArquivoDestino As String, Optional ByRef vlblStatus As Label = Nothing) As Boolean
         varArquivo = varArquivoDestino
         Do While InStr(varArquivo, "\") <> 0
-            varArquivo = Mid(varArquivo, InStr(varArquivo, "\") + 1, 100)
+            varArquivo = Mid(varArquivo, InStr(varArquivo, "\") + 1)
         Loop
 
         httpClient = New WebClient
@@ -190,10 +190,11 @@ Public Class cDown
 
         ' Opens a file stream (System.IO.FileStream) to read the file to be uploaded
         Dim _FileStream As System.IO.FileStream = _FileInfo.OpenRead()
+        Dim _Stream As System.IO.Stream = Nothing
 
         Try
             ' Stream to which the file to be upload is written.
-            Dim _Stream As System.IO.Stream = _FtpWebRequest.GetRequestStream()
+            _Stream = _FtpWebRequest.GetRequestStream()
 
             ' Here the Upload start.
             Dim intContentLength As Integer = _FileStream.Read(byBuffer, 0, intBufferLength)
@@ -213,6 +214,10 @@ Public Class cDown
             _FileStream.Dispose()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Upload Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Finally
+            ' Both streams are closed after an error too.
+            If Not IsNothing(_Stream) Then _Stream.Dispose()
+            _FileStream.Dispose()
         End Try
 
     End Sub

@@ -49,10 +49,11 @@ Public Class cEmail
         Return vEmail.Enviar(15000)
     End Function
     Public Shared Function Email_EnviarVeltatia(ByVal varDestinatario As String, ByVal varAssunto As String, ByVal varTexto As String, Optional varAnexos As String = "") As Boolean
+        Dim vSMTP As New SmtpClient
+        Dim vMensagem As New MailMessage
         Try
-            Dim vSMTP As New SmtpClient
-            Dim vMensagem As New MailMessage
-            vSMTP.Credentials = New NetworkCredential("registro@empresa.example", "<SMTP_PASSWORD>")
+            ' Each account's password is a setting in ValviZa.ini [Email], kept as BDSenha is.
+            vSMTP.Credentials = New NetworkCredential("registro@empresa.example", DesCripto(ConfigGet(Funcoes.App_Path() & "\ValviZa.ini", "Email", "registro@empresa.example", "")))
             vSMTP.Port = 587
             vSMTP.Host = "smtp.empresa.example"
             vSMTP.Timeout = 120000
@@ -105,22 +106,27 @@ Public Class cEmail
             vSMTP.Send(vMensagem)
             Return True
         Catch ex As Exception
-            ' Any failure, including a malformed address or a missing attachment file, returns
-            ' False without writing a log line.
+            ' Any failure, including a malformed address or a missing attachment file, is logged
+            ' and returns False.
+            cFile.AddLogArqTXT("Erro Email (registro@empresa.example) : " & varDestinatario)
+            cFile.AddLogArqTXT(ex.Message)
             Return False
+        Finally
+            Libera(vMensagem, vSMTP)
         End Try
     End Function
 
     Public Shared Function Email_EnviarVeltatia2(ByVal varEmitenteNome As String, ByVal varDestinatario As String, ByVal varAssunto As String, ByVal varTexto As String, Optional varAnexos As String = "", Optional varTimeOut As Integer = 120000) As Boolean
-        If Confere_Email(varDestinatario) = False Then
+        ' Only the first address of a ';' list becomes a recipient, and only it is checked.
+        If Confere_Email(Split(varDestinatario, ";")(0)) = False Then
             cFile.AddLogArqTXT("Erro confere Email : " & varDestinatario)
             Return False
         End If
 
+        Dim vSMTP As New SmtpClient
+        Dim vMensagem As New MailMessage
         Try
-            Dim vSMTP As New SmtpClient
-            Dim vMensagem As New MailMessage
-            vSMTP.Credentials = New NetworkCredential("mail@notas.example", "<SMTP_PASSWORD>")
+            vSMTP.Credentials = New NetworkCredential("mail@notas.example", DesCripto(ConfigGet(Funcoes.App_Path() & "\ValviZa.ini", "Email", "mail@notas.example", "")))
             vSMTP.Port = 587
             vSMTP.Host = "smtp.notas.example"
             ' varTimeOut is in milliseconds; the default 120000 is two minutes.
@@ -162,19 +168,21 @@ Public Class cEmail
             cFile.AddLogArqTXT("Erro Email (mail@notas.example) : " & varDestinatario)
             cFile.AddLogArqTXT(ex.Message)
             Return False
+        Finally
+            Libera(vMensagem, vSMTP)
         End Try
     End Function
 
     Public Shared Function Email_EnviarVeltatiaGD(ByVal varEmitenteNome As String, ByVal varDestinatario As String, ByVal varAssunto As String, ByVal varTexto As String, Optional varAnexos As String = "", Optional varTimeOut As Integer = 120000) As Boolean
-        If Confere_Email(varDestinatario) = False Then
+        If Confere_Email(Split(varDestinatario, ";")(0)) = False Then
             cFile.AddLogArqTXT("Erro confere Email : " & varDestinatario)
             Return False
         End If
 
+        Dim vSMTP As New SmtpClient
+        Dim vMensagem As New MailMessage
         Try
-            Dim vSMTP As New SmtpClient
-            Dim vMensagem As New MailMessage
-            vSMTP.Credentials = New NetworkCredential("mail@empresa.example", "<SMTP_PASSWORD>")
+            vSMTP.Credentials = New NetworkCredential("mail@empresa.example", DesCripto(ConfigGet(Funcoes.App_Path() & "\ValviZa.ini", "Email", "mail@empresa.example", "")))
             vSMTP.Port = 587
             vSMTP.Host = "smtpout.secureserver.net"
             vSMTP.Timeout = varTimeOut
@@ -190,9 +198,9 @@ Public Class cEmail
             End If
 
             vMensagem = New MailMessage
-            ' varEmitenteNome becomes the display name in the "Name <address>" form that
-            ' MailAddress parses.
-            vMensagem.From = New MailAddress(varEmitenteNome & " <mail@empresa.example>")
+            ' varEmitenteNome is the display name, given apart from the address so that a comma,
+            ' quote or angle bracket in it is kept as text.
+            vMensagem.From = New MailAddress("mail@empresa.example", varEmitenteNome)
             vMensagem.To.Add(vDestinatario)
             Dim vAnexo As String
             Do While InStr(varAnexos, ";") <> 0
@@ -212,8 +220,22 @@ Public Class cEmail
             cFile.AddLogArqTXT("Erro Email GD : " & varDestinatario)
             cFile.AddLogArqTXT(ex.Message)
             Return False
+        Finally
+            Libera(vMensagem, vSMTP)
         End Try
     End Function
+
+    ''' <summary>
+    ''' Closes the message's attachment files, whether it was sent or not, and releases the client.
+    ''' Mono's Attachment leaves its stream open when disposed, so each stream is closed first.
+    ''' </summary>
+    Private Shared Sub Libera(ByVal varMensagem As MailMessage, ByVal varSMTP As SmtpClient)
+        For Each vAnexo As Attachment In varMensagem.Attachments
+            vAnexo.ContentStream.Dispose()
+        Next
+        varMensagem.Dispose()
+        varSMTP.Dispose()
+    End Sub
 
     Public Shared Function EnviarEmail_MailAzy(ByVal varDestinatario As String, ByVal varAssunto As String, ByVal varTexto As String) As String
 

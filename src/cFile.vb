@@ -14,12 +14,13 @@ Public Class cFile
         ' appended. If the delete fails, the line is appended to the old content.
         If varOutput = True And Exists(vArquivotxt) = True Then Apaga_Arquivo(vArquivotxt)
         Try
-            ' Opens and closes the file for each line and adds CRLF. File.AppendText writes UTF-8
-            ' and creates the file if it is missing.
-            Dim vTexto As StreamWriter = File.AppendText(vArquivotxt)
-            vTexto.Write(varLinhaTXT & vbCrLf)
-            vTexto.Flush()
-            vTexto.Close()
+            ' Opens and closes the file for each line, also when the write fails, and adds CRLF.
+            ' File.AppendText writes UTF-8 and creates the file if it is missing.
+            Using vTexto As StreamWriter = File.AppendText(vArquivotxt)
+                vTexto.Write(varLinhaTXT & vbCrLf)
+                vTexto.Flush()
+                vTexto.Close()
+            End Using
             Return True
         Catch ex As Exception
             Return False
@@ -118,7 +119,9 @@ Public Class cFile
     End Function
     Public Shared Function ReadLines(ByVal varArquivoTXT As String, Optional varEncoding As System.Text.Encoding = Nothing) As List(Of String)
         Dim vRet As New List(Of String)
-        For Each vLinha As String In System.IO.File.ReadLines(varArquivoTXT)
+        ' Without an encoding the file is read as UTF-8.
+        If IsNothing(varEncoding) = True Then varEncoding = System.Text.Encoding.UTF8
+        For Each vLinha As String In System.IO.File.ReadLines(varArquivoTXT, varEncoding)
             vRet.Add(vLinha)
         Next
         Return vRet

@@ -163,7 +163,7 @@ Public Class cFormat
         Return Format(vData, "yyyy-MM-dd")
     End Function
     Public Shared Function DataHoraMySQL(vData As DateTime) As String
-        Return Format(vData, "yyyy-MM-dd HH:mm:sss")
+        Return Format(vData, "yyyy-MM-dd HH:mm:ss")
     End Function
 
 
@@ -825,11 +825,11 @@ Public Class cFormat
 
         If vR.Length <> 13 Then Return False
 
-        ' Mid and Right read the raw argument rather than vR. Input with separators gives a
-        ' 12-character slice that is not all digits, so the check fails.
-        Dim varDigito As String = DVEAN13(Mid(varCodEAN13, 1, 12))
+        ' The check digit is worked out and compared on the digits alone, so separators or a
+        ' trailing space don't matter.
+        Dim varDigito As String = DVEAN13(Mid(vR, 1, 12))
 
-        If varDigito = Right(varCodEAN13, 1) Then
+        If varDigito = Right(vR, 1) Then
             Confere_EAN13 = True
         Else
             Confere_EAN13 = False

@@ -12,7 +12,10 @@ Public Class cSkinForm
             Exit Sub
         End If
 
-        Dim bitSkin As New Bitmap(Image.FromFile(vPath))
+        ' The copy keeps no hold on the file, which is released at once.
+        Dim vImagem As Image = Image.FromFile(vPath)
+        Dim bitSkin As New Bitmap(vImagem)
+        vImagem.Dispose()
 
 
         ' From here on, any failing statement is skipped and the next one runs. A form without one
@@ -106,6 +109,7 @@ Public Class cSkinForm
             varForm.Controls("pnlMenuL").BackColor = Get_Color(bitSkin, 20, 45)
             varForm.BackColor = Get_Color(bitSkin, 20, 45)
         End If
+        bitSkin.Dispose()
 
     End Sub
     ''' <summary>
@@ -191,7 +195,9 @@ Public Class cSkinForm
                             .Cursor = Cursors.Hand
                             Dim varSkin As String = Funcoes.App_Path & "\Skin\btn-" & .PN_Style & ".png"
                             If cFile.Exists(varSkin) = True Then
-                                Dim bBT As New Bitmap(Image.FromFile(varSkin))
+                                Dim vImagemBT As Image = Image.FromFile(varSkin)
+                                Dim bBT As New Bitmap(vImagemBT)
+                                vImagemBT.Dispose()
                                 ' The parent panel is already recoloured, because a Panel gets its
                                 ' back colour before its children are visited.
                                 .PN_BorderBackColor = .Parent.BackColor
@@ -201,6 +207,7 @@ Public Class cSkinForm
                                 .BackColor = Get_Color(bBT, 40, 12)
                                 .FlatAppearance.MouseOverBackColor = Get_Color(bBT, 40, 16)
                                 .FlatAppearance.MouseDownBackColor = Get_Color(bBT, 40, 22)
+                                bBT.Dispose()
                             End If
                         End If
                         Dim varSkinICO As String

@@ -239,7 +239,7 @@ Public Class cWinInfo
 
             'Estabelecer O Nome Do Servidor
             objMydueda.Server = Dns.GetHostName()
-            objMydueda.NamespacePath = "rootCIMV2"
+            objMydueda.NamespacePath = "root\CIMV2"
             'Estabelecer O  Caminho Relativo.
             objMydueda.RelativePath = "Win32_Computersystem.Name='" + objMydueda.Server + "'"
 

@@ -83,6 +83,7 @@ Public Class fPrincipal
         ' The size is cut by one because a 1-pixel pen draws one pixel right of and below the
         ' rectangle.
         e.Graphics.DrawRectangle(p, New Rectangle(0, 0, sender.Width - 1, sender.Height - 1))
+        p.Dispose()
     End Sub
 
     Private Sub fPrincipal_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -117,7 +118,8 @@ Public Class fPrincipal
         ' This replaces the terminal number read from the database above.
         lblTerminal.Text = ConfigGet(App_Path() & "\" & varArquivoConfig & ".ini", varSecao, "NTerminal", "000")
 
-        If varModoBackUp = "1" Then
+        ' Either backup mode reads its next run from lblProximoBCK.
+        If varModoBackUp = "1" Or varModoBackUpServerGeral = "1" Then
             lblProximoBCK.Text = Date.Now.AddMinutes(Randomize(10, 30))
             varBCKList = DirList(App_Path() & "/Copias", "*.ini", TipoRet.FileName)
         End If
@@ -169,200 +171,205 @@ Public Class fPrincipal
 
     ''' <summary>
     ''' The timer is off while the tick runs. DoEvents inside the sync would otherwise let another
-    ''' tick start on top of this one.
+    ''' tick start on top of this one. Finally turns it back on, also after an error.
     ''' </summary>
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         lblHora.Text = Date.Now
         Timer1.Enabled = False
 
-        AddLogTXT(" ------------------------------------- ")
-        AddLogTXT(" - Próximo LWeb : " & varProximoLogin)
+        Try
+            AddLogTXT(" ------------------------------------- ")
+            AddLogTXT(" - Próximo LWeb : " & varProximoLogin)
 
-        ' The update check, login and inventory block runs every 40 to 80 minutes.
-        If Date.Now > varProximoLogin Then
-            varProximoLogin = Date.Now.AddMinutes(Randomize(40, 80))
+            ' The update check, login and inventory block runs every 40 to 80 minutes.
+            If Date.Now > varProximoLogin Then
+                varProximoLogin = Date.Now.AddMinutes(Randomize(40, 80))
 
-            Verifica_Atualizacoes(Nothing)
+                Verifica_Atualizacoes(Nothing)
 
-            If LblValviZaINI.Visible = False Then
-                LoginVeltatia()
-            End If
-
-            ' LblInicio is set only on a real day change, not on the first pass while the label
-            ' still reads "00".
-            If lblDiaProcessando.Text <> Format(DateTime.Now.Day, "00") Then
-                If lblDiaProcessando.Text <> "00" Then LblInicio.Visible = True
-                lblDiaProcessando.Text = Format(DateTime.Now.Day, "00")
-            End If
-            Me.Top = Screen.PrimaryScreen.WorkingArea.Height - Me.Height
-            Me.Left = Screen.PrimaryScreen.WorkingArea.Width - Me.Width
-
-            If LblValviZaINI.Visible = False Then
-                Verifica_Inventario()
-            End If
-
-        End If
-
-        If varModoBridge = True Then
-            Dim varPlus As Integer = 0
-
-            ' A visible LblInicio widens every window once, for example products go from 1 to 6
-            ' days, prices from 1 to 91 days, and clientes from 0 to 90 days.
-            If LblInicio.Visible = True Then varPlus = 1
-
-            vgADOComWeb.OpenBD("GestorNet")
-
-
-            If varBridgeProdutos = "1" Then
-                Try
-                    If Envia_Produtos(1 + (varPlus * 5)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Envia_Produtos")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Envia_Produtos")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Envia_Produtos " & ex.Message)
-                End Try
-                Try
-                    If Baixa_Produtos(3 + (varPlus * 5)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Baixa_Produtos ")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Baixa_Produtos")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Baixa_Produtos " & ex.Message)
-                End Try
-
-                Try
-                    If Envia_Precos(1 + (varPlus * 90)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Envia_Precos")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Envia_Precos")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Envia_Precos " & ex.Message)
-                End Try
-                Try
-                    If Baixa_Precos(1 + (varPlus * 90)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Baixa_Precos")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Baixa_Precos")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Baixa_Precos " & ex.Message)
-                End Try
-            End If
-            If varBridgeProdutos = "D" Then
-                Try
-                    If Baixa_Produtos(3 + (varPlus * 5)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Baixa_Produtos ")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Baixa_Produtos")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Baixa_Produtos " & ex.Message)
-                End Try
-
-                Try
-                    If Baixa_Precos(1 + (varPlus * 90)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Baixa_Precos")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Baixa_Precos")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Baixa_Precos " & ex.Message)
-                End Try
-            End If
-
-            If varBridgeClientes = True Then
-                If Baixa_SyncTabela("clientes", (varPlus * 90)) = True Then
-                    AddLogTXT(" ---- Atualização OK ---- clientes")
-                Else
-                    AddLogTXT(" ---- Erro ---- clientes")
+                If LblValviZaINI.Visible = False Then
+                    LoginVeltatia()
                 End If
+
+                ' LblInicio is set only on a real day change, not on the first pass while the label
+                ' still reads "00".
+                If lblDiaProcessando.Text <> Format(DateTime.Now.Day, "00") Then
+                    If lblDiaProcessando.Text <> "00" Then LblInicio.Visible = True
+                    lblDiaProcessando.Text = Format(DateTime.Now.Day, "00")
+                End If
+                Me.Top = Screen.PrimaryScreen.WorkingArea.Height - Me.Height
+                Me.Left = Screen.PrimaryScreen.WorkingArea.Width - Me.Width
+
+                If LblValviZaINI.Visible = False Then
+                    Verifica_Inventario()
+                End If
+
             End If
 
-            If varBridgeContasRP = True Then
-                Try
-                    If Envia_ContasRP(1 + (varPlus * 90)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Envia_ContasRP")
+            If varModoBridge = True Then
+                Dim varPlus As Integer = 0
+
+                ' A visible LblInicio widens every window once, for example products go from 1 to 6
+                ' days, prices from 1 to 91 days, and clientes from 0 to 90 days.
+                If LblInicio.Visible = True Then varPlus = 1
+
+                vgADOComWeb.OpenBD("GestorNet")
+
+
+                If varBridgeProdutos = "1" Then
+                    Try
+                        If Envia_Produtos(1 + (varPlus * 5)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Envia_Produtos")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Envia_Produtos")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Envia_Produtos " & ex.Message)
+                    End Try
+                    Try
+                        If Baixa_Produtos(3 + (varPlus * 5)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Baixa_Produtos ")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Baixa_Produtos")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Baixa_Produtos " & ex.Message)
+                    End Try
+
+                    Try
+                        If Envia_Precos(1 + (varPlus * 90)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Envia_Precos")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Envia_Precos")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Envia_Precos " & ex.Message)
+                    End Try
+                    Try
+                        If Baixa_Precos(1 + (varPlus * 90)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Baixa_Precos")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Baixa_Precos")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Baixa_Precos " & ex.Message)
+                    End Try
+                End If
+                If varBridgeProdutos = "D" Then
+                    Try
+                        If Baixa_Produtos(3 + (varPlus * 5)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Baixa_Produtos ")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Baixa_Produtos")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Baixa_Produtos " & ex.Message)
+                    End Try
+
+                    Try
+                        If Baixa_Precos(1 + (varPlus * 90)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Baixa_Precos")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Baixa_Precos")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Baixa_Precos " & ex.Message)
+                    End Try
+                End If
+
+                If varBridgeClientes = True Then
+                    If Baixa_SyncTabela("clientes", (varPlus * 90)) = True Then
+                        AddLogTXT(" ---- Atualização OK ---- clientes")
                     Else
-                        AddLogTXT(" ---- Erro ---- Envia_ContasRP")
+                        AddLogTXT(" ---- Erro ---- clientes")
                     End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Envia_ContasRP " & ex.Message)
-                End Try
-                Try
-                    If SyncTabela("contas_rp", (varPlus * 1)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Contas SKey ")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Contas SKey")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Contas SKey " & ex.Message)
-                End Try
+                End If
+
+                If varBridgeContasRP = True Then
+                    Try
+                        If Envia_ContasRP(1 + (varPlus * 90)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Envia_ContasRP")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Envia_ContasRP")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Envia_ContasRP " & ex.Message)
+                    End Try
+                    Try
+                        If SyncTabela("contas_rp", (varPlus * 1)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Contas SKey ")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Contas SKey")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Contas SKey " & ex.Message)
+                    End Try
+                End If
+
+                If varBridgeFaturamentos = True Then
+                    Try
+                        If Envia_SyncTabela("vendac", 1 + (varPlus * 90)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- vendac")
+                        Else
+                            AddLogTXT(" ---- Erro ---- vendac")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- vendac " & ex.Message)
+                    End Try
+                    Try
+                        If Envia_SyncTabela("vendai", 1 + (varPlus * 90)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- vendai")
+                        Else
+                            AddLogTXT(" ---- Erro ---- vendai")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- vendai " & ex.Message)
+                    End Try
+
+                    Try
+                        If Envia_SyncTabela("pagamentos", 1 + (varPlus * 90)) = True Then
+                            AddLogTXT(" ---- Atualização OK ---- Envia_Pagamentos")
+                        Else
+                            AddLogTXT(" ---- Erro ---- Envia_Pagamentos")
+                        End If
+                    Catch ex As Exception
+                        AddLogTXT(" ---- Erro ---- Envia_Pagamentos " & ex.Message)
+                    End Try
+                End If
+
+                ' Clearing it here makes the wide windows run for a single pass after a day change or
+                ' an icon click.
+                LblInicio.Visible = False
             End If
 
-            If varBridgeFaturamentos = True Then
-                Try
-                    If Envia_SyncTabela("vendac", 1 + (varPlus * 90)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- vendac")
-                    Else
-                        AddLogTXT(" ---- Erro ---- vendac")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- vendac " & ex.Message)
-                End Try
-                Try
-                    If Envia_SyncTabela("vendai", 1 + (varPlus * 90)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- vendai")
-                    Else
-                        AddLogTXT(" ---- Erro ---- vendai")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- vendai " & ex.Message)
-                End Try
-
-                Try
-                    If Envia_SyncTabela("pagamentos", 1 + (varPlus * 90)) = True Then
-                        AddLogTXT(" ---- Atualização OK ---- Envia_Pagamentos")
-                    Else
-                        AddLogTXT(" ---- Erro ---- Envia_Pagamentos")
-                    End If
-                Catch ex As Exception
-                    AddLogTXT(" ---- Erro ---- Envia_Pagamentos " & ex.Message)
-                End Try
-            End If
-
-            ' Clearing it here makes the wide windows run for a single pass after a day change or
-            ' an icon click.
-            LblInicio.Visible = False
-        End If
-
-        If varModoBackUp = "1" Then
-            ' The label text is the only store of the next backup time. It is converted to a date
-            ' for this comparison.
-            If Date.Now > lblProximoBCK.Text Then
-                Efetua_BCKServidorGeral("Veltatia")
-                lblProximoBCK.Text = Date.Now.AddMinutes(Randomize(180, 360))
-            End If
-        End If
-
-        ' The next run is set to tomorrow 02:00 before the backup starts. Efetua_BCKServidorGeral
-        ' then overwrites the label from the HoraBck list when that list is not empty.
-        If varModoBackUpServerGeral = "1" Then
-            ' The designer text "00/00/0000 00:00" is not a date. Load writes a real date only
-            ' when ModoBackup is "1", and until then this branch never fires.
-            If IsDate(lblProximoBCK.Text) = True Then
+            ' With the server-wide mode on, the label is that backup's schedule, as the button also
+            ' runs that backup then.
+            If varModoBackUp = "1" And varModoBackUpServerGeral <> "1" Then
+                ' The label text is the only store of the next backup time. It is converted to a date
+                ' for this comparison.
                 If Date.Now > lblProximoBCK.Text Then
-                    lblProximoBCK.Text = Data(Date.Now.AddDays(1)) & " 02:00:00"
-                    Efetua_BCKServidorGeral("ServerGeral")
+                    Efetua_BCKServidorGeral("Veltatia")
+                    lblProximoBCK.Text = Date.Now.AddMinutes(Randomize(180, 360))
                 End If
             End If
-        End If
 
-        AddLogTXT(" ------------------------------------- ")
-        Timer1.Enabled = True
+            ' The next run is set to tomorrow 02:00 before the backup starts. Efetua_BCKServidorGeral
+            ' then overwrites the label from the HoraBck list when that list is not empty.
+            If varModoBackUpServerGeral = "1" Then
+                ' The designer text "00/00/0000 00:00" is not a date. Load writes a real date when
+                ' either backup mode is on.
+                If IsDate(lblProximoBCK.Text) = True Then
+                    If Date.Now > lblProximoBCK.Text Then
+                        lblProximoBCK.Text = Data(Date.Now.AddDays(1)) & " 02:00:00"
+                        Efetua_BCKServidorGeral("ServerGeral")
+                    End If
+                End If
+            End If
+
+            AddLogTXT(" ------------------------------------- ")
+        Finally
+            Timer1.Enabled = True
+        End Try
     End Sub
 
     Private Sub Verifica_Inventario()
@@ -375,7 +382,7 @@ Public Class fPrincipal
         varDtMes = cBDEstoque.UltimoInventario(varAdoCom, "000001")
         ' Builds year-month strings for the last inventory and for the previous month. A March run
         ' expects an inventory for February. This only writes to the log.
-        If IsNothing(varDtMes) = True Then varDtMes = Date.Now.AddMonths(-2)
+        If varDtMes = Nothing Then varDtMes = Date.Now.AddMonths(-2)
         If Format(varDtMes, "yyyyMM") <> Format(Date.Now.AddMonths(-1), "yyyyMM") Then
             AddLogTXT("** Gerando invetário : " & Data_MesFim(varDtMes.AddMonths(1)) & " **")
             Application.DoEvents()
@@ -476,8 +483,8 @@ Public Class fPrincipal
                     vgADOComLoc.Comando_SQL("Update " & varTabela & " set KeyDate = '" & DataMySQL(varRow("KeyDate")) & "' Where Id = '" & varRow("Id") & "' ", False)
                 End If
             Else
-                AddLogTXT(" - ERRO Sync Envia : " & vgADOComLoc.vMessage)
-                AddLogArqTXT(" - ERRO Sync Envia : " & vgADOComLoc.vMessage, "")
+                AddLogTXT(" - ERRO Sync Envia : " & vgADOComWeb.vMessage)
+                AddLogArqTXT(" - ERRO Sync Envia : " & vgADOComWeb.vMessage, "")
             End If
         Next
         AddLogTXT(" ---- Fim envio '" & varTabela & "' ---- ")
@@ -769,7 +776,7 @@ Public Class fPrincipal
             varRowWeb("UCusto_NotaFiscalGeral") = varRowLocal("UCusto_NotaFiscalGeral")
             varRowWeb("PrecoVenda") = varRowLocal("PrecoVenda")
 
-            vgADOComWeb.UpdateRow(Nothing)
+            If vgADOComWeb.UpdateRow(Nothing) = False Then Return False
 
         Next
         AddLogTXT(" ---- Fim envio produtos ---- ")
@@ -993,6 +1000,8 @@ Public Class fPrincipal
     End Sub
 
     Private Sub PN_BtnFA1_Click(sender As Object, e As EventArgs) Handles PN_BtnFA1.Click
+        ' Clicked during a tick's DoEvents, the timer is off and the tick turns it back on.
+        Dim varTimerLigado As Boolean = Timer1.Enabled
         Timer1.Enabled = False
         PN_BtnFA1.Enabled = False
         ' Restarts the HoraBck schedule from its first entry before the manual run.
@@ -1003,7 +1012,7 @@ Public Class fPrincipal
             Efetua_BCKServidorGeral("Veltatia")
         End If
         PN_BtnFA1.Enabled = True
-        Timer1.Enabled = True
+        Timer1.Enabled = varTimerLigado
     End Sub
     Private Sub Efetua_BCK()
         Dim varArq As String
@@ -1245,10 +1254,11 @@ Public Class fPrincipal
                     If IsNumeric(vTabela.Rows(varLinha)("Rows")) = False Then Continue For
 
                     Dim varRegsCopiados As Long
-                    ' Dumps the table in 5000-row chunks. The count is floored and the loop bound
-                    ' is inclusive, so 12000 rows gives Int(2.4) = 2 and offsets 0, 5000 and
-                    ' 10000. The filter "1" keeps every row and LIMIT picks the chunk.
-                    varRegsCopiados = Int(vTabela.Rows(varLinha)("Rows") / 5000)
+                    ' Dumps the table in 5000-row chunks, counted exactly, since the status Rows is
+                    ' only an estimate for InnoDB. The count is floored and the loop bound is
+                    ' inclusive, so 12000 rows gives Int(2.4) = 2 and offsets 0, 5000 and 10000.
+                    ' The filter "1" keeps every row and LIMIT picks the chunk.
+                    varRegsCopiados = Int(varMyCon.FillTable("select count(*) from `" & varTable & "`").Rows(0)(0) / 5000)
                     For varContLoop = 0 To varRegsCopiados
                         AddLogTXT(varBancoAtual & "--Copiando -- " & varTable & " " & varContLoop * 5000)
                         AddLogArqTXT(varBancoAtual & "--Copiando -- " & varTable, "bck")

@@ -12,6 +12,11 @@ End Enum
 
 Public Class fSplash
     Dim varLoop As Integer = 0
+    ''' <summary>
+    ''' Held for the whole run: a mutex that is collected releases its name, and a second copy
+    ''' would then start.
+    ''' </summary>
+    Shared appMutex As Mutex
 
     ''' <summary>
     ''' Each tick runs one step, picked by varLoop: 0 instance check, 1 updates, 2 autoexec, 3
@@ -65,7 +70,7 @@ Public Class fSplash
                 vgVersaoNome = lblVersaoNome.Text
                 Dim appNewInstance As Boolean
                 ' Named by the product name: a second copy gets appNewInstance False and exits.
-                Dim appMutex As New Mutex(True, vgVersaoNome, appNewInstance)
+                appMutex = New Mutex(True, vgVersaoNome, appNewInstance)
                 If appNewInstance = False Then
                     Me.Timer1.Enabled = False
                     MsgBox("O sistema já está aberto.", vbInformation + vbOKOnly, "Aviso")

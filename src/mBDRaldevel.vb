@@ -53,8 +53,8 @@ Module mBDRaldevel
             Dim xWSVersao As New pWSVersao.WSVersaoSoapClient
 
             ' The login is started without waiting for its result, and any exception is ignored,
-            ' so the caller always continues.
-            xWSVersao.LoginAsync(mVarCnpjFornecedor, mVarNTerminal, mVarUsuarioNome, vgVersaoNome, vgVersaoBuild, mVarWinCrypto, "")
+            ' so the caller always continues. The client's channel is released once it ends.
+            xWSVersao.LoginAsync(mVarCnpjFornecedor, mVarNTerminal, mVarUsuarioNome, vgVersaoNome, vgVersaoBuild, mVarWinCrypto, "").ContinueWith(Sub(t) xWSVersao.Abort())
 
         Catch ex As Exception
         End Try
@@ -112,8 +112,10 @@ Module mBDRaldevel
         Dim _Row As DataRow = vgADOComLoc.FindRow("configpn", _
                                           "N_Terminal = '" & mValor & "'" & _
                                           " and Codigo = '" & Replace(varCodigo, "'", "''") & "'")
+        ' With no row to read or fill, the default is returned.
         If (IsNothing(_Row)) Then
             MsgBox("Erro config : " & varCodigo, MsgBoxStyle.Information, "Aviso")
+            Return ValorDefault
         End If
 
         ' A missing setting is created with the default value and saved, so later calls find it.

@@ -164,7 +164,7 @@ Module mForms
                         If IsNothing(dgv.DataSource) Then
                             dgv.Rows.Clear()
                         Else
-                            dgv.DataSource = DBNull.Value
+                            dgv.DataSource = Nothing
                             dgv.Refresh()
                         End If
                         For indexColumn As Integer = 0 To dgv.Columns.Count - 1
@@ -234,8 +234,10 @@ Module mForms
                 vDesenho = vSender.CreateGraphics()
                 vDesenho.Clear(vSender.BackColor)
                 vDesenho.DrawRectangle(vPen, vRectangle)
+                vDesenho.Dispose()
             Catch EX As Exception
             End Try
+            vPen.Dispose()
         End Sub
 
         ''' <summary>
@@ -364,8 +366,6 @@ Module mForms
             End If
             For i = 0 To vObject.Controls.Count - 1
                 Dim vControl As Control = vObject.Controls(i)
-                If vControl.Name.Contains("TabPage2") Then Beep()
-                If vControl.Controls.Count > 0 Then Beep()
                 If TypeOf vObject.Controls(i) Is TabControl Then
                     vReturn.AddJSon(Form2JSon(vControl))
                 Else
@@ -497,7 +497,7 @@ Module mForms
         Dim varMovendo As DataGridViewColumn = vGridview.Columns(vColunaNomeMov)
         Dim varDisplayMov As Integer = varMovendo.DisplayIndex
 
-        vGridview.Columns.RemoveAt(varDisplayMov)
+        vGridview.Columns.Remove(varMovendo)
         vGridview.Columns.Insert(varDisplayPOS + 1, varMovendo)
         varMovendo.DisplayIndex = varDisplayPOS + 1
         vGridview.Refresh()

@@ -7,9 +7,10 @@ Module mSistema
         Try
             Dim Webserver As New pWSVersao.WSVersaoSoapClient
             Dim varVersaoBD As String = Webserver.VersaoExe(vgVersaoNome)
+            Webserver.Close()
 
             If varVersaoBD <> vgVersaoBuild And varVersaoBD <> "Err" Then
-                Dim varLblX As Label = Nothing
+                Dim varLblX As Label = vlblStatus
                 Atualiza_Versao_EXE(varLblX)
             End If
 
@@ -171,7 +172,8 @@ Module mSistema
             Try
                 My.Computer.FileSystem.CopyFile(varFile.FullName, varFile.FullName.Replace("\Atualizacoes", ""), True)
             Catch ex As Exception
-
+                ' Stops the update, which keeps its folder, and tells the caller which file failed.
+                Throw New IOException("Não foi possível atualizar " & varFile.FullName.Replace("\Atualizacoes", "") & " : " & ex.Message, ex)
             End Try
         Next
 

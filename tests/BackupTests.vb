@@ -3,13 +3,16 @@ Public Class BackupTests
     Private ReadOnly Copias As String = Path.Combine(Pasta, "Copias", "Auto", "ServidorGeral")
 
     ''' <summary>
-    ''' A database of over 5000 rows and one to ignore; ServerGeral.ini ignores every other database
-    ''' too, and holds the given HoraBck times. An old folder and zip wait to be deleted.
+    ''' A database of over 5000 rows, whose status estimate is lower than its count, as InnoDB's
+    ''' often is, and one to ignore; ServerGeral.ini ignores every other database too, and holds the
+    ''' given HoraBck times. An old folder and zip wait to be deleted.
     ''' </summary>
     Private Function Prepara(ByVal varModoBackup As String, ByVal varServerGeral As String, ByVal ParamArray varHoras() As String) As ValviZa.fPrincipal
         NovoBanco("valviza_bck")
-        Executa("valviza_bck", "create table grande (Id INT PRIMARY KEY, Texto VARCHAR(20)); " &
+        Executa("valviza_bck", "create table grande (Id INT PRIMARY KEY, Texto VARCHAR(20)) STATS_AUTO_RECALC=0; " &
                 "insert into grande select seq, concat('linha-', seq) from seq_1_to_12000; analyze table grande; " &
+                "update mysql.innodb_table_stats set n_rows = 9000 where database_name = 'valviza_bck' and table_name = 'grande'; " &
+                "rename table grande to grande_velha, grande_velha to grande; " &
                 "insert into empresas (Id, Codigo, CPF, NomeFantasia) values (1, '000001', '12345678000199', 'Loja Backup')")
         NovoBanco("valviza_bck_fora")
         Dim vIgnorar As New List(Of String)
@@ -88,6 +91,7 @@ Public Class BackupTests
     Public Sub Botao_ServerGeral_CopiaSemEnviarAntesDaUltimaHora()
         Dim vPrincipal = Prepara("0", "1", "00:00:00", "23:59:59")
         Try
+            Assert.True(IsDate(vPrincipal.lblProximoBCK.Text))
             Dim vAntes As Integer = Emails("BCK - ServidorGeral").Count
             vPrincipal.PN_BtnFA1.PerformClick()
             Dim vPasta = ConfereCopia()
@@ -100,6 +104,21 @@ Public Class BackupTests
             Assert.Equal(vAntes, Emails("BCK - ServidorGeral").Count)
             Assert.Contains("Sem envio do e-mail", File.ReadAllText(Path.Combine(Pasta, "Logs", "Log-bck-" & Format(Date.Now, "yyyyMMdd") & ".TXT")))
             Assert.True(vPrincipal.PN_BtnFA1.Enabled)
+        Finally
+            vPrincipal.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Timer_ServerGeral_TemAHoraMesmoComOsDoisModos()
+        Dim vPrincipal = Prepara("1", "1", "00:00:00", "23:59:59")
+        Try
+            Assert.True(Espera(Function() Not vPrincipal.Visible, 10))
+            vPrincipal.lblProximoBCK.Text = Date.Now.AddMinutes(-1)
+            Passo(vPrincipal)
+            Dim vPasta = ConfereCopia()
+            Assert.True(File.Exists(Path.Combine(vPasta, "##mysql-Copia-Geral.SQL")))
+            Assert.Equal(Format(Date.Now, "dd/MM/yyyy") & " 23:59:59", vPrincipal.lblProximoBCK.Text)
         Finally
             vPrincipal.Dispose()
         End Try

@@ -95,8 +95,9 @@ Public Class JanelaTests
 
     <Fact>
     Public Sub PN_BtnFA_Contorno_Foco_Desabilitado_E_Check()
-        Using vPainel As New Panel(), vA As New Botao With {.Name = "a", .PN_IsCheck = True, .PN_ColorChecked = Color.Navy},
-              vB As New Botao With {.Name = "b", .PN_IsCheck = True, .PN_ColorChecked = Color.Navy}
+        ' Made at run time, without a Name.
+        Using vPainel As New Panel(), vA As New Botao With {.PN_IsCheck = True, .PN_ColorChecked = Color.Navy},
+              vB As New Botao With {.PN_IsCheck = True, .PN_ColorChecked = Color.Navy}
             vPainel.Controls.AddRange({vA, vB})
             vA.PN_BorderSize = 2
             vA.FlatAppearance.BorderColor = Color.Red
@@ -119,6 +120,9 @@ Public Class JanelaTests
 
             vA.PerformClick()
             Assert.True(vA.PN_Checked)
+            Assert.Equal(Color.Navy, vA.BackColor)
+            vA.Enabled = False
+            vA.Enabled = True
             Assert.Equal(Color.Navy, vA.BackColor)
             vB.PerformClick()
             Assert.True(vB.PN_Checked)

@@ -55,6 +55,23 @@ Public Class PonteTests
     End Sub
 
     <Fact>
+    Public Sub Passo_ComErro_ReligaOTimer()
+        ' The bridge on without the web database: the pass fails, and the timer goes on.
+        NovoBanco(Loc)
+        EscreveIni("ValviZa", "ModoBackup=0", "BDCliente=" & Loc)
+        Executa(Loc, "insert into terminais (N_Terminal, WinCrypto) values ('001', '" & ValviZa.cWinInfo.GetWindowsInstalCryptography() & "'); " &
+                "insert into configpn (N_Terminal, Codigo, Valor) values ('001', 'ValviZa-Bridge', '1')")
+        Dim vPrincipal = AbrePrincipal()
+        Try
+            GetType(ValviZa.fPrincipal).GetField("varProximoLogin", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(vPrincipal, Date.Now.AddDays(1))
+            Assert.Throws(Of Reflection.TargetInvocationException)(Sub() Passo(vPrincipal))
+            Assert.True(vPrincipal.Timer1.Enabled)
+        Finally
+            vPrincipal.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Produtos_SoBaixa_ComD()
         Dim vPrincipal = Prepara("ValviZa-Produtos=D")
         Try

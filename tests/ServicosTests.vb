@@ -99,6 +99,26 @@ Public Class ServicosTests
         Dim vDown As New ValviZa.cDown
         Assert.False(vDown.Web_Down("https://www.updates-server.example/Downs/App/falta.rar", vDestino, Nothing))
         Assert.False(File.Exists(vDestino))
+        ' A deep folder: the part after the first "\" is over 100 characters.
+        If Directory.Exists(Path.Combine(Pasta, "Baixados")) Then Directory.Delete(Path.Combine(Pasta, "Baixados"), True)
+        Dim vFundo As String = Pasta & "\Baixados\" & New String("a"c, 60) & "\" & New String("b"c, 60) & "\unrar.dll"
+        Assert.True(vDown.Web_Down("https://www.updates-server.example/Downs/DLLs/unrar.dll", vFundo, Nothing))
+        Assert.True(File.Exists(vFundo))
+    End Sub
+
+    <Fact>
+    Public Sub AtualizacaoArquivosApp_ArquivoPreso_ParaEGuardaAPasta()
+        ' Larger than a FileStream's buffer, as setup.sh makes the site's files.
+        Dim vFonte As String = Path.Combine(Servidor, "Downs", "App", "Raldevel2-PI")
+        Directory.CreateDirectory(vFonte)
+        File.WriteAllBytes(Path.Combine(vFonte, "app-teste.dat"), New Byte(65535) {})
+        Dim vAlvo As String = Path.Combine(Pasta, "app-teste.dat")
+        File.WriteAllText(vAlvo, "velho")
+        Using File.Open(vAlvo, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Assert.Throws(Of IOException)(Sub() ValviZa.Atualiza_Versao_ArquivosApp(Nothing))
+        End Using
+        Assert.True(File.Exists(Path.Combine(Pasta, "Atualizacoes", "app-teste.dat")))
+        Assert.Equal("velho", File.ReadAllText(vAlvo))
     End Sub
 
 End Class
