@@ -495,7 +495,6 @@ Module mForms
         Dim varDisplayPOS As Integer = varPos.DisplayIndex
 
         Dim varMovendo As DataGridViewColumn = vGridview.Columns(vColunaNomeMov)
-        Dim varDisplayMov As Integer = varMovendo.DisplayIndex
 
         vGridview.Columns.Remove(varMovendo)
         vGridview.Columns.Insert(varDisplayPOS + 1, varMovendo)
