@@ -85,10 +85,10 @@ Public Class cDown
             Next
         Else
 
-            Dim teste As New FileInfo(varArquivoDestino)
+            Dim varInfoArquivo As New FileInfo(varArquivoDestino)
             ' A failed download (the site lacks the file) leaves no file behind.
-            If teste.Exists = False Then Return False
-            Dim fInfoLen = teste.Length
+            If varInfoArquivo.Exists = False Then Return False
+            Dim fInfoLen = varInfoArquivo.Length
             ' A completed download of zero bytes still counts as failure.
             If fInfoLen = 0 Then
                 varDownCompleto = False
@@ -129,7 +129,7 @@ Public Class cDown
         cFile.GravaTXT(Funcoes.App_Path() + "/Update.txt", "Fazendo down...", False, False)
         Return True
     End Function
-    Private Sub dpc(ByVal sender As Object, ByVal e As DownloadProgressChangedEventArgs) _
+    Private Sub httpClient_DownloadProgressChanged(ByVal sender As Object, ByVal e As DownloadProgressChangedEventArgs) _
         Handles httpClient.DownloadProgressChanged
 
         If Not IsNothing(lblStatus) Then

@@ -9,7 +9,7 @@ Public Class cFormat
         Return Strings.Left(varTexto, varComp)
     End Function
 
-    Public Shared Function Rigth(varTexto As String, varComp As Integer) As String
+    Public Shared Function Right(varTexto As String, varComp As Integer) As String
         Return Strings.Right(varTexto, varComp)
     End Function
 
@@ -173,7 +173,7 @@ Public Class cFormat
         ' comes back as passed, punctuation included.
         If Len(Somente_Numero(varTXT, "")) <> 8 Then Return varTXT
 
-        varTXT = Rigth("00000000" + Somente_Numero(varTXT, ""), 8)
+        varTXT = Right("00000000" + Somente_Numero(varTXT, ""), 8)
 
         Return Mid(varTXT, 1, 4) + "." + Mid(varTXT, 5, 2) + "." + Mid(varTXT, 7, 2)
 
@@ -789,7 +789,7 @@ Public Class cFormat
         ' Without this, 00000000 would pass, because the computed digit for 0000000 is 0.
         If varCI * 1 = 0 Then Return False
 
-        If lF_sDC(Left(varCI, 7)) = Right(varCI, 1) Then
+        If DVCIUruguai(Left(varCI, 7)) = Right(varCI, 1) Then
             Return True
         End If
 
@@ -803,18 +803,18 @@ Public Class cFormat
     ''' would index past the weights array. For 1234567 the total is 148, and 10 - 8 gives 2, so
     ''' 12345672 is valid.
     ''' </summary>
-    Private Shared Function lF_sDC(ByVal vsSerie As String) As String
+    Private Shared Function DVCIUruguai(ByVal varSerie As String) As String
 
-        Dim v_iMultis() As Integer = {2, 9, 8, 7, 6, 3, 4}
+        Dim vPesos() As Integer = {2, 9, 8, 7, 6, 3, 4}
 
-        Dim v_IResult = vsSerie.Substring(0, vsSerie.Length).Select(
-            Function(vS, xi) New With {.Val = Val(vS) * v_iMultis(xi), .Index = xi})
+        Dim vParcelas = varSerie.Select(
+            Function(vCaracter, vIndice) New With {.Val = Val(vCaracter) * vPesos(vIndice), .Index = vIndice})
 
-        Dim v_iTotal = v_IResult.Sum(Function(v_) v_.Val)
-        Dim v_iModulo = 10 - (v_iTotal Mod 10)
-        If v_iModulo = 10 Then v_iModulo = 0
+        Dim vTotal = vParcelas.Sum(Function(vParcela) vParcela.Val)
+        Dim vDigito = 10 - (vTotal Mod 10)
+        If vDigito = 10 Then vDigito = 0
 
-        Return v_iModulo
+        Return vDigito
 
     End Function
 

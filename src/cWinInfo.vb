@@ -27,9 +27,9 @@ Public Class cWinInfo
 
     Public Shared Function GetResolucaoMonitor() As String
         ' Only the primary screen is measured, giving a result like "1920x1080".
-        Dim LargeMonitor As Integer = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width
+        Dim LarguraMonitor As Integer = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width
         Dim AlturaMonitor As Integer = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height
-        Return LargeMonitor & "x" & AlturaMonitor
+        Return LarguraMonitor & "x" & AlturaMonitor
     End Function
 
     ''' <summary>
@@ -162,7 +162,7 @@ Public Class cWinInfo
             varResultado = cFormat.Soma_ASCII(cFormat.ASCII_Puro(varFabricante.Trim))
             ' The fallback ID depends on the last 28 characters of GetWindowsVersion, so changing
             ' that format or reinstalling Windows changes this value.
-            varWSERIAL = cFormat.Soma_ASCII_Exp(cFormat.Rigth(GetWindowsVersion(), 28))
+            varWSERIAL = cFormat.Soma_ASCII_Exp(cFormat.Right(GetWindowsVersion(), 28))
             varResultado = varResultado & "-W" & varWSERIAL
         End If
         Return varResultado
@@ -205,8 +205,8 @@ Public Class cWinInfo
             If varResultado.Length > 0 Then
                 varResultado = varResultado.Substring(2)
             End If
-            ' Several processors are joined with ", " before cFormat.Rigth is applied with 10.
-            varResultado = Trim(cFormat.Rigth(varResultado, 10))
+            ' Several processors are joined with ", " before cFormat.Right is applied with 10.
+            varResultado = Trim(cFormat.Right(varResultado, 10))
             Return varResultado
         Catch ex As Exception
             ' A WMI failure returns the fixed "999999999", which callers cannot tell apart from a
@@ -235,17 +235,17 @@ Public Class cWinInfo
     Shared Function TrocaNomeComputador(ByVal varNomeNovo As String) As Boolean
         Try
             ' Mudar o caminho do objeto 
-            Dim objMydueda As New System.Management.ManagementPath()
+            Dim objCaminho As New System.Management.ManagementPath()
 
             'Estabelecer O Nome Do Servidor
-            objMydueda.Server = Dns.GetHostName()
-            objMydueda.NamespacePath = "root\CIMV2"
+            objCaminho.Server = Dns.GetHostName()
+            objCaminho.NamespacePath = "root\CIMV2"
             'Estabelecer O  Caminho Relativo.
-            objMydueda.RelativePath = "Win32_Computersystem.Name='" + objMydueda.Server + "'"
+            objCaminho.RelativePath = "Win32_Computersystem.Name='" + objCaminho.Server + "'"
 
             'Criar um objeto gerenciamento
 
-            Dim objComputerSystem As New System.Management.ManagementObject(objMydueda)
+            Dim objComputerSystem As New System.Management.ManagementObject(objCaminho)
             Dim parametro(0) As Object
             parametro(0) = varNomeNovo
             objComputerSystem.InvokeMethod("Rename", parametro)

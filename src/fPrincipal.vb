@@ -24,7 +24,7 @@ Public Class fPrincipal
     Dim varBCKHoraNum As Integer = 0
     Dim varBCKHorarios As New List(Of String)
 
-    Dim varInvetario As Boolean = False
+    Dim varInventario As Boolean = False
     ''' <summary>
     ''' Set a day back so the first tick runs the login block straight away.
     ''' </summary>
@@ -124,7 +124,7 @@ Public Class fPrincipal
             varBCKList = DirList(App_Path() & "/Copias", "*.ini", TipoRet.FileName)
         End If
 
-        varInvetario = ConfigGet(App_Path() & "\" & varArquivoConfig & ".ini", varSecao, "GeraInventario", "0")
+        varInventario = ConfigGet(App_Path() & "\" & varArquivoConfig & ".ini", varSecao, "GeraInventario", "0")
 
         If LblValviZaINI.Visible = False Then
             Dim varRow As DataRow
@@ -376,7 +376,7 @@ Public Class fPrincipal
         Dim varAdoCom As cBancoDados
         Dim varDtMes As Date
 
-        If varInvetario = "0" Then Exit Sub
+        If varInventario = "0" Then Exit Sub
 
         varAdoCom = New cBancoDados(Nothing)
         varDtMes = cBDEstoque.UltimoInventario(varAdoCom, "000001")
@@ -440,7 +440,7 @@ Public Class fPrincipal
                 ' company characters, "-" and 20 characters take 28, which leaves 22 for
                 ' GeraBigKey. The "Loc" and "Web" markers record which side created the key, and
                 ' Envia_ContasRP tests for "Web".
-                varSkey = GeraBigKey() & "-Loc" & Rigth(vgEmpresaCodigo, 3) & "-" & GeraBigKeyString(20, True)
+                varSkey = GeraBigKey() & "-Loc" & cFormat.Right(vgEmpresaCodigo, 3) & "-" & GeraBigKeyString(20, True)
                 ' If KeyDate has the ON UPDATE CURRENT_TIMESTAMP default added by
                 ' Verifica_Tabela_Keys, this UPDATE also moves the stored local KeyDate to now.
                 vgADOComLoc.Comando_SQL("Update " & varTabela & " set SKey = '" & varSkey & "' Where Id = '" & varRow("Id") & "' ", False)
@@ -526,7 +526,7 @@ Public Class fPrincipal
                 If varEnviados > 99 Then Exit For
                 AddLogTXT(" - Atualizando falta de SKey... " & varRow("Id"))
                 Dim varSkey As String
-                varSkey = GeraBigKey() & "-Web" & Rigth(vgEmpresaCodigo, 3) & "-" & GeraBigKeyString(20, True)
+                varSkey = GeraBigKey() & "-Web" & cFormat.Right(vgEmpresaCodigo, 3) & "-" & GeraBigKeyString(20, True)
                 vgADOComWeb.Comando_SQL("Update " & varTabela & " set SKey = '" & varSkey & "' Where Id = '" & SqlTexto(varRow("Id")) & "' ", False)
                 varRow("SKey") = varSkey
                 varEnviados = varEnviados + 1
@@ -972,7 +972,7 @@ Public Class fPrincipal
         ' Reassigning Text raises TextChanged again. The nested call ends once the text is 500
         ' characters or fewer.
         If txtLog.Text.Length > 500 Then
-            txtLog.Text = Rigth(txtLog.Text, 500)
+            txtLog.Text = cFormat.Right(txtLog.Text, 500)
         End If
         If Me.WindowState = FormWindowState.Normal Then
             rolarTextBox()

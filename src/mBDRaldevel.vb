@@ -10,31 +10,31 @@ Module mBDRaldevel
         vgEmpresaDados = New EmpresaDados()
 
         vgADOComLoc.OpenBD("")
-        Dim _Rowss As DataRow = vgADOComLoc.FindRow("Empresas", "Id = '1'")
+        Dim _Row As DataRow = vgADOComLoc.FindRow("Empresas", "Id = '1'")
 
         If vgADOComLoc.vIDNew = True Then Exit Sub
         If vgADOComLoc.vRowNew <> vRowRet.Existe Then Exit Sub
 
-        vgEmpresaDados.CNPJ = _Rowss("CPF").ToString
-        vgEmpresaDados.Nome = _Rowss("Nome").ToString
-        vgEmpresaDados.NomeFantasia = _Rowss("NomeFantasia").ToString
-        vgEmpresaDados.CEP = _Rowss("CEP").ToString
-        vgEmpresaDados.CRT = _Rowss("CRT").ToString
-        vgEmpresaDados.End_Bairro = _Rowss("Bairro").ToString
-        vgEmpresaDados.End_Complemento = _Rowss("Complemento").ToString
-        vgEmpresaDados.End_Numero = _Rowss("Numero").ToString
-        vgEmpresaDados.End_Rua = _Rowss("Endereco").ToString
-        vgEmpresaDados.E_mail = _Rowss("E_mail").ToString
+        vgEmpresaDados.CNPJ = _Row("CPF").ToString
+        vgEmpresaDados.Nome = _Row("Nome").ToString
+        vgEmpresaDados.NomeFantasia = _Row("NomeFantasia").ToString
+        vgEmpresaDados.CEP = _Row("CEP").ToString
+        vgEmpresaDados.CRT = _Row("CRT").ToString
+        vgEmpresaDados.End_Bairro = _Row("Bairro").ToString
+        vgEmpresaDados.End_Complemento = _Row("Complemento").ToString
+        vgEmpresaDados.End_Numero = _Row("Numero").ToString
+        vgEmpresaDados.End_Rua = _Row("Endereco").ToString
+        vgEmpresaDados.E_mail = _Row("E_mail").ToString
 
-        vgEmpresaDados.InscricaoEstadual = _Rowss("InscricaoEstadual").ToString
-        vgEmpresaDados.InscricaoMunicipal = _Rowss("InscricaoMunicipal").ToString
-        vgEmpresaDados.Municipio = _Rowss("Municipio").ToString
+        vgEmpresaDados.InscricaoEstadual = _Row("InscricaoEstadual").ToString
+        vgEmpresaDados.InscricaoMunicipal = _Row("InscricaoMunicipal").ToString
+        vgEmpresaDados.Municipio = _Row("Municipio").ToString
         vgEmpresaDados.Pais = "Brasil"
-        vgEmpresaDados.RegimeApuracao = _Rowss("RegimeApuracao").ToString
-        vgEmpresaDados.Site = _Rowss("HTTP").ToString
-        vgEmpresaDados.Telefone = _Rowss("Telefone").ToString
-        vgEmpresaDados.UF = _Rowss("UF").ToString
-        vgEmpresaDados._Apelido = _Rowss("ApelidoPasta").ToString
+        vgEmpresaDados.RegimeApuracao = _Row("RegimeApuracao").ToString
+        vgEmpresaDados.Site = _Row("HTTP").ToString
+        vgEmpresaDados.Telefone = _Row("Telefone").ToString
+        vgEmpresaDados.UF = _Row("UF").ToString
+        vgEmpresaDados._Apelido = _Row("ApelidoPasta").ToString
 
     End Sub
 

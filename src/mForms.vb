@@ -223,7 +223,7 @@ Module mForms
             childForm.BringToFront()
             childForm.Show()
         End Sub
-        Public Shared Sub DrawBoder(ByRef vSender As Object, ByVal vCor As Color)
+        Public Shared Sub DrawBorder(ByRef vSender As Object, ByVal vCor As Color)
             Dim vDesenho As Graphics
             Dim vPen As Pen = New Pen(vCor, 1)
             ' DrawRectangle with a 1-pixel pen covers width+1 pixels. On a 100x30 control, the
@@ -244,7 +244,7 @@ Module mForms
         ''' The panel gets the sender's size at call time. It has no Dock or Anchor, so it does not
         ''' follow later resizes.
         ''' </summary>
-        Public Shared Sub DrawBoderAddPnl(ByRef vSender As Object, ByVal vCor As Color)
+        Public Shared Sub DrawBorderAddPnl(ByRef vSender As Object, ByVal vCor As Color)
             Dim vPanel = New Panel With {
                 .BackColor = vCor,
                 .Top = 0,
@@ -620,12 +620,12 @@ Module mForms
             End If
             For ii = 0 To vGridview.Columns.Count - 1
                 varForeColor = Color.Black
-                Dim varBackblue = Color.Silver
+                Dim varBackSilver = Color.Silver
                 ' Black and Silver are averaged per channel: 0/2 + 192/2 = 96, which gives
                 ' RGB(96,96,96) for read-only columns.
-                Dim varR As Integer = varForeColor.R / 2 + varBackblue.R / 2
-                Dim varG As Integer = varForeColor.G / 2 + varBackblue.G / 2
-                Dim varB As Integer = varForeColor.B / 2 + varBackblue.B / 2
+                Dim varR As Integer = varForeColor.R / 2 + varBackSilver.R / 2
+                Dim varG As Integer = varForeColor.G / 2 + varBackSilver.G / 2
+                Dim varB As Integer = varForeColor.B / 2 + varBackSilver.B / 2
                 varForeColor = Color.FromArgb(varR, varG, varB)
                 If vGridview.Columns(ii).ReadOnly Then
                     vGridview.Rows(i).Cells(ii).Style.ForeColor = varForeColor

@@ -29,7 +29,7 @@ Module mSistema
         End If
 
         If Not File.Exists("C:\VeltaTia\P.Auxiliares\mysqldump.exe") Then
-            Baixa_Dumpp(vlblStatus)
+            Baixa_Dump(vlblStatus)
         End If
 
     End Sub
@@ -63,7 +63,7 @@ Module mSistema
         End If
     End Sub
 
-    Private Sub Baixa_Dumpp(Optional ByRef vlblStatus As Label = Nothing)
+    Private Sub Baixa_Dump(Optional ByRef vlblStatus As Label = Nothing)
         Dim varArquivoRAR As String = "mysqldump.rar" '-----> seta o nome do arquivo que sera feito o download
         Dim varURL As String = "https://www.updates-server.example/Downs/App/" & varArquivoRAR ' -----> Endereco do arquivo a ser baixado
         Dim varArquivoDestino As String = App_Path() & "\Atualizacoes\" & varArquivoRAR ' -----> Arquivo que sera criado depois do download
