@@ -1,4 +1,4 @@
-''' <summary>Jobs 13 and 14: the backups of every database on the server, from the timer and the button.</summary>
+''' <summary>The backups of every database on the server, from the timer and the button.</summary>
 Public Class BackupTests
     Private ReadOnly Copias As String = Path.Combine(Pasta, "Copias", "Auto", "ServidorGeral")
 

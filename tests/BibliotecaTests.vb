@@ -1,6 +1,6 @@
 ''' <summary>
-''' The library code that no job reaches yet: stock, files, archives, mail, HTTP form posts, grids
-''' and PN_Text.
+''' The library code that the program's start does not reach: stock, files, archives, mail, HTTP
+''' form posts, grids and PN_Text.
 ''' </summary>
 Public Class BibliotecaTests
     Private Const Estoque As String = "valviza_estoque"

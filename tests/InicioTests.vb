@@ -1,4 +1,4 @@
-''' <summary>Jobs 1 and 3: the splash steps and the main window's load on an empty database.</summary>
+''' <summary>The splash steps and the main window's load on an empty database.</summary>
 Public Class InicioTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>Jobs 15 and 16: the main window's handling, its log, and the PN_ controls.</summary>
+''' <summary>The main window's handling, its log, and the PN_ controls.</summary>
 Public Class JanelaTests
 
     Private Shared Sub Chama(ByVal varObjeto As Object, ByVal varMetodo As String, ByVal ParamArray varArgs() As Object)

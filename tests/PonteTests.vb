@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 8 to 12: one pass of fPrincipal's timer moves rows between the local database and the
+''' One pass of fPrincipal's timer moves rows between the local database and the
 ''' web one, with this terminal's bridge settings on.
 ''' </summary>
 Public Class PonteTests

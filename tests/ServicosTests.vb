@@ -1,4 +1,4 @@
-''' <summary>Jobs 4, 5 and 6 and the outside calls of the backups, through the stand-in server.</summary>
+''' <summary>The update check, the autoexec and the web login, and the outside calls of the backups, through the stand-in server.</summary>
 Public Class ServicosTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>The cBancoDados rules that every job rests on.</summary>
+''' <summary>The cBancoDados rules that the program rests on.</summary>
 Public Class cBancoDadosTests
 
     <Fact>
