@@ -27,10 +27,10 @@ Public Class PN_BtnFA
         MyBase.New
         Me.InitializeComponent()
         MyBase.BackColor = Color.FromArgb(40, 172, 100)
-        MyBase.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(CType(CType(36, Byte), Integer), CType(CType(155, Byte), Integer), CType(CType(89, Byte), Integer))
+        MyBase.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(36, 155, 89)
         MyBase.FlatAppearance.BorderSize = 0
-        MyBase.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(36, Byte), Integer), CType(CType(155, Byte), Integer), CType(CType(89, Byte), Integer))
-        MyBase.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(86, Byte), Integer), CType(CType(186, Byte), Integer), CType(CType(131, Byte), Integer))
+        MyBase.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(36, 155, 89)
+        MyBase.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(86, 186, 131)
         ' FlatAppearance colours only apply with FlatStyle.Flat, and UseVisualStyleBackColor is
         ' turned off below so that BackColor is painted.
         MyBase.FlatStyle = System.Windows.Forms.FlatStyle.Flat

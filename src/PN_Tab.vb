@@ -34,8 +34,7 @@ Public Class PN_Tab
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         If m.Msg = TCM_ADJUSTRECT Then
-            Dim vCampoR As RECT = m.GetLParam(GetType(RECT))
-            Dim vRect As RECT = vCampoR
+            Dim vRect As RECT = m.GetLParam(GetType(RECT))
 
             ' Overwritten before MyBase.WndProc, so the native control adjusts these
             ' parent-relative bounds, widened by Margin, instead of the sent rectangle; e.g. Left

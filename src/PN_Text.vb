@@ -206,7 +206,7 @@ Public Class PN_Text
         ' "007"). Values with separators or decimals are compared as they are written.
         If IsNumeric(txtPN.Text) And IsNumeric(vTextAnterior) And (txtPN.Text & vTextAnterior).All(AddressOf Char.IsDigit) Then
             Dim stTemp As String = String.Join("", Enumerable.Repeat("0", txtPN.Text.Length))
-            vTextAnterior = Format(CDbl(vTextAnterior) * 1, stTemp)
+            vTextAnterior = Format(CDbl(vTextAnterior), stTemp)
         End If
 
         ' TextChangeComplete is raised before TextAnterior is updated, so handlers here still read

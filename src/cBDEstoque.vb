@@ -29,7 +29,7 @@ Public Class cBDEstoque
                 varComplemento = "Serviço - " & varComplemento
             Else
                 If IsNumeric(vcDT.Rows(0).Item("Estoque").ToString) Then
-                    varSaldoInicial = CDbl(vcDT.Rows(0).Item("Estoque").ToString) * 1
+                    varSaldoInicial = CDbl(vcDT.Rows(0).Item("Estoque").ToString)
                 Else
                     varSaldoInicial = 0
                 End If
@@ -61,7 +61,7 @@ Public Class cBDEstoque
         vcDr("CodigoHistorico") = varCodigoHistorico
         vcDr("Complemento") = varComplemento
         vcDr("TipoES") = varTipoES
-        vcDr("CustoFiscal") = CDbl(varCusto)
+        vcDr("CustoFiscal") = varCusto
         vcDr("Calc_SaldoEstoque") = varSaldoInicial
         vcADOCom.UpdateRow(Nothing)
 
@@ -113,12 +113,12 @@ Public Class cBDEstoque
                         varCusto = CDbl(vcDT.Rows(i).Item("UCusto_NotaFiscalGeral").ToString) * varSaldo
                     End If
                     If IsNumeric(dtInv.Rows(0).Item("Calc_CustoMedio").ToString) Then
-                        If CDbl(dtInv.Rows(0).Item("Calc_CustoMedio").ToString) * 1 > 0 Then
+                        If CDbl(dtInv.Rows(0).Item("Calc_CustoMedio").ToString) > 0 Then
                             varCusto = CDbl(dtInv.Rows(0).Item("Calc_CustoMedio").ToString) * varSaldo
                         End If
                     End If
                     If IsNumeric(dtInv.Rows(0).Item("Custo_NF").ToString) Then
-                        If CDbl(dtInv.Rows(0).Item("Custo_NF").ToString) * 1 > 0 Then
+                        If CDbl(dtInv.Rows(0).Item("Custo_NF").ToString) > 0 Then
                             varCusto = CDbl(dtInv.Rows(0).Item("Custo_NF").ToString) * varSaldo
                         End If
                     End If
@@ -145,16 +145,16 @@ Public Class cBDEstoque
                     End If
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "E" Then
-                    varSaldoFinal = varSaldoFinal + CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
+                    varSaldoFinal = varSaldoFinal + CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "S" Then
-                    varSaldoFinal = varSaldoFinal - CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
+                    varSaldoFinal = varSaldoFinal - CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "A" Then
-                    varSaldoFinal = CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
+                    varSaldoFinal = CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "C" Then
-                    varSaldoFinal = CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
+                    varSaldoFinal = CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
                 End If
             Next
 
@@ -168,27 +168,27 @@ Public Class cBDEstoque
             vcDr("Fechado") = "A"
             vcDr("CodigoProduto") = vcDT.Rows(i).Item("CodigoProduto").ToString
             vcDr("Unidade") = vcDT.Rows(i).Item("Unidade").ToString
-            vcDr("EstoqueContado") = varSaldoFinal * 1
-            If varSaldoFinal * 1 <= 0 Then varCusto = 0
-            vcDr("Custo_NF") = varCusto * 1
+            vcDr("EstoqueContado") = varSaldoFinal
+            If varSaldoFinal <= 0 Then varCusto = 0
+            vcDr("Custo_NF") = varCusto
             vcADOCom.UpdateRow(Nothing)
 
             Dim varIDINV As String = vcADOCom.GetRowID
 
-            Produtos_MovEstoque(vcADOCom, "INV-" & varIDINV, varDataInventario, varCodigoLoja, vcDT.Rows(i).Item("CodigoProduto").ToString, varSaldoFinal * 1, "A", "Inventario", "Inventário - A", varCusto * 1)
+            Produtos_MovEstoque(vcADOCom, "INV-" & varIDINV, varDataInventario, varCodigoLoja, vcDT.Rows(i).Item("CodigoProduto").ToString, varSaldoFinal, "A", "Inventario", "Inventário - A", varCusto)
             varSaldoFinal = 0
             CMD = "Select * from produtos_movestoquef Where CodigoLoja = '" & varCodigoLoja & "' and CodigoProduto = '" & vcDT.Rows(i).Item("CodigoProduto") & "' Order by DataMovimento, Id "
             dtMov = vcADOCom.FillTable(CMD)
             For iM As Integer = 0 To dtMov.Rows.Count - 1
                 If dtMov.Rows(iM).Item("TipoES").ToString = "E" Then
-                    varSaldoFinal = varSaldoFinal + CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
+                    varSaldoFinal = varSaldoFinal + CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "S" Then
-                    varSaldoFinal = varSaldoFinal - CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
+                    varSaldoFinal = varSaldoFinal - CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "A" Then
                     'Será corrigido no ultimo loop
-                    If CDbl(dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString) * 1 <> varSaldoFinal Then
+                    If CDbl(dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString) <> varSaldoFinal Then
                         varLogTexto = "Dif. em Mov-A encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                         varLogTexto = varLogTexto & " : (err) " & dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString
                         varLogTexto = varLogTexto & " ---> (corr) " & varSaldoFinal
@@ -200,8 +200,8 @@ Public Class cBDEstoque
                     End If
                 End If
                 If dtMov.Rows(iM).Item("TipoES").ToString = "C" Then
-                    varSaldoFinal = CDbl(dtMov.Rows(iM).Item("Quantidade").ToString) * 1
-                    If CDbl(dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString) * 1 <> varSaldoFinal Then
+                    varSaldoFinal = CDbl(dtMov.Rows(iM).Item("Quantidade").ToString)
+                    If CDbl(dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString) <> varSaldoFinal Then
                         varLogTexto = "Dif. em Mov-C encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                         varLogTexto = varLogTexto & " : (err) " & dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString
                         varLogTexto = varLogTexto & " ---> (corr) " & varSaldoFinal
@@ -212,7 +212,7 @@ Public Class cBDEstoque
                         End If
                     End If
                 End If
-                If CDbl(dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString) * 1 <> varSaldoFinal Then
+                If CDbl(dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString) <> varSaldoFinal Then
                     varLogTexto = "Dif. em Mov-G encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                     varLogTexto = varLogTexto & " : (err) " & dtMov.Rows(iM).Item("Calc_SaldoEstoque").ToString
                     varLogTexto = varLogTexto & " ---> (corr) " & varSaldoFinal
@@ -225,7 +225,7 @@ Public Class cBDEstoque
             Next
             Dim varSaldoME As String = vcDT.Rows(i).Item("EstQuantidade_" & varCodigoLoja).ToString
             If IsNumeric(varSaldoME) Then
-                If CDbl(varSaldoME) * 1 <> (varSaldoFinal * 1) Then
+                If CDbl(varSaldoME) <> varSaldoFinal Then
                     varLogTexto = "Dif. SALDO FINAL ME encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                     varLogTexto = varLogTexto & " : " & vcDT.Rows(i).Item("EstQuantidade_" & varCodigoLoja).ToString
                     varLogTexto = varLogTexto & " ---> " & varSaldoFinal
@@ -283,7 +283,7 @@ Public Class cBDEstoque
             vcDr("Fechado") = "A"
             vcDr("CodigoProduto") = vcDT.Rows(i).Item("CodigoProduto").ToString
             vcDr("Unidade") = vcDT.Rows(i).Item("Unidade").ToString
-            vcDr("EstoqueContado") = varSaldoAnt * 1
+            vcDr("EstoqueContado") = varSaldoAnt
             If IsNumeric(vcDT.Rows(i).Item("UCusto_NotaFiscalGeral").ToString) Then
                 varCusto = CDbl(vcDT.Rows(i).Item("UCusto_NotaFiscalGeral").ToString)
             End If
@@ -291,12 +291,12 @@ Public Class cBDEstoque
                 varCusto = CDbl(vcDT.Rows(i).Item("MCusto_NotaFiscalGeral").ToString)
             End If
 
-            vcDr("Custo_NF") = varCusto * 1
+            vcDr("Custo_NF") = varCusto
             vcADOCom.UpdateRow(Nothing)
 
             Dim varIDINV As String = vcADOCom.GetRowID
 
-            Produtos_MovEstoque(vcADOCom, "INV-" & varIDINV, varDataInventario, varCodigoLoja, vcDT.Rows(i).Item("CodigoProduto").ToString, varSaldoAnt * 1, "A", "Inventario", "Inventário - A", varCusto * 1)
+            Produtos_MovEstoque(vcADOCom, "INV-" & varIDINV, varDataInventario, varCodigoLoja, vcDT.Rows(i).Item("CodigoProduto").ToString, varSaldoAnt, "A", "Inventario", "Inventário - A", varCusto)
         Next
     End Sub
 
@@ -320,20 +320,20 @@ Public Class cBDEstoque
             Dim dtMov As DataTable = vcADOCom.FillTable(CMD)
             For iMov As Integer = 0 To dtMov.Rows.Count - 1
                 If dtMov.Rows(iMov).Item("TipoES").ToString = "E" Then
-                    varSaldo = varSaldo + CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString) * 1
+                    varSaldo = varSaldo + CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString)
                 End If
                 If dtMov.Rows(iMov).Item("TipoES").ToString = "S" Then
-                    varSaldo = varSaldo - CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString) * 1
+                    varSaldo = varSaldo - CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString)
                 End If
                 If dtMov.Rows(iMov).Item("TipoES").ToString = "A" Then
-                    If CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString) * 1 <> varSaldo Then
-                        varSaldo = CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString) * 1
+                    If CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString) <> varSaldo Then
+                        varSaldo = CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString)
                         varIDNew = vcADOCom.Comando_SQL("Update produtos_movestoquef set Calc_SaldoEstoque = '" & Format(varSaldo, "0.000").Replace(",", ".") & "' Where Id = '" & dtMov.Rows(iMov).Item("ID") & "'", False)
                     End If
                 End If
                 If dtMov.Rows(iMov).Item("TipoES").ToString = "C" Then
-                    varSaldo = CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString) * 1
-                    If CDbl(dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString) * 1 <> varSaldo Then
+                    varSaldo = CDbl(dtMov.Rows(iMov).Item("Quantidade").ToString)
+                    If CDbl(dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString) <> varSaldo Then
                         varLogTexto = "Dif. em Mov-C encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                         varLogTexto = varLogTexto & " : (err) " & dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString
                         varLogTexto = varLogTexto & " ---> (corr) " & varSaldo
@@ -342,7 +342,7 @@ Public Class cBDEstoque
                         varIDNew = vcADOCom.Comando_SQL("Update produtos_movestoquef set Calc_SaldoEstoque = '" & Format(varSaldo, "0.000").Replace(",", ".") & "' Where Id = '" & dtMov.Rows(iMov).Item("ID") & "'", False)
                     End If
                 End If
-                If CDbl(dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString) * 1 <> varSaldo Then
+                If CDbl(dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString) <> varSaldo Then
                     varLogTexto = "Dif. em Mov-G encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                     varLogTexto = varLogTexto & " : (err) " & dtMov.Rows(iMov).Item("Calc_SaldoEstoque").ToString
                     varLogTexto = varLogTexto & " ---> (corr) " & varSaldo
@@ -354,7 +354,7 @@ Public Class cBDEstoque
 
             Dim varSaldoME As String = vcDT.Rows(i).Item("EstQuantidade_" & varCodigoLoja).ToString
             If IsNumeric(varSaldoME) Then
-                If CDbl(varSaldoME) * 1 <> (varSaldo * 1) Then
+                If CDbl(varSaldoME) <> varSaldo Then
                     varLogTexto = "Dif. SALDO FINAL ME encontrado em : " & vcDT.Rows(i).Item("CodigoProduto").ToString
                     varLogTexto = varLogTexto & " : " & vcDT.Rows(i).Item("EstQuantidade_" & varCodigoLoja).ToString
                     varLogTexto = varLogTexto & " ---> " & varSaldo
@@ -416,7 +416,7 @@ Public Class cBDEstoque
             For iM As Integer = 0 To dtMov.Rows.Count - 1
                 'gravando o valor originai da compra
                 If varCNFiscal = 0 Then
-                    varCNFiscal = CDbl(dtMov.Rows(iM).Item("CustoFiscal").ToString) * 1
+                    varCNFiscal = CDbl(dtMov.Rows(iM).Item("CustoFiscal").ToString)
                 End If
                 If dtMov.Rows(iM).Item("CodigoHistorico").ToString = "NFCompras" Then
                     varCNFiscal = CDbl(dtMov.Rows(iM).Item("CustoFiscal").ToString)

@@ -20,10 +20,9 @@ Public Class cConfig_Ini
     (ByVal Section As String, ByVal Key As String, ByVal Value As String, ByVal FilePath As String) As Integer
     Function ReadValue(ByVal section As String, key As String) As String
         Dim sb As New StringBuilder(255)
-        Dim i As Integer
         ' The 255 buffer cuts values to 254 characters. A missing section or key returns the empty
         ' default.
-        i = GetPrivateProfileString(section, key, "", sb, 255, Path)
+        GetPrivateProfileString(section, key, "", sb, 255, Path)
         Return sb.ToString()
     End Function
     Sub WriteValue(ByVal section As String, ByVal key As String, ByVal value As String)

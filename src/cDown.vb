@@ -88,9 +88,8 @@ Public Class cDown
             Dim varInfoArquivo As New FileInfo(varArquivoDestino)
             ' A failed download (the site lacks the file) leaves no file behind.
             If varInfoArquivo.Exists = False Then Return False
-            Dim fInfoLen = varInfoArquivo.Length
             ' A completed download of zero bytes still counts as failure.
-            If fInfoLen = 0 Then
+            If varInfoArquivo.Length = 0 Then
                 varDownCompleto = False
                 varArquivo = ""
                 For i = 1 To 5

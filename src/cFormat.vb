@@ -57,8 +57,6 @@ Public Class cFormat
     ' retorna formato para data
     Public Shared Function Data(vDataTXT As String) As String
 
-        Dim varTXT As String = vDataTXT
-
         If Trim(vDataTXT) = "" Then Return ""
 
         If IsDate(vDataTXT) Then  ' para caso da gravação padrão .net
@@ -88,7 +86,6 @@ Public Class cFormat
 
     Public Shared Function DataMmYYYY(vDataTXT As String, vDigitosM As Integer) As String
 
-        Dim varTXT As String = vDataTXT
         Dim varData As Date
 
         If Trim(vDataTXT) = "" Then Return ""
@@ -130,8 +127,6 @@ Public Class cFormat
 
     ' retorna formato para data
     Public Shared Function DataHora(vDataTXT As String) As String
-
-        Dim varTXT As String = vDataTXT
 
         If Trim(vDataTXT) = "" Then Return ""
 
@@ -454,7 +449,6 @@ Public Class cFormat
     Public Shared Function Format_CPFCNPJ(ByVal vTexto As String, Optional varZerosEsquerda As Boolean = False) As String
 
         Dim varPonto As String = "."
-        Dim varTraco As String = ""
         Dim varTXT As String = vTexto
         Dim vReturn As Boolean = False
 
@@ -518,7 +512,6 @@ Public Class cFormat
     Public Shared Function Format_CPFCNPJ(ByRef vObj As Object, Optional vColore As Boolean = False) As Boolean
 
         Dim varPonto As String = "."
-        Dim varTraco As String = ""
         Dim varTXT As String = vObj.Text
         Dim vReturn As Boolean = False
 
@@ -571,7 +564,6 @@ Public Class cFormat
     Public Shared Function Format_CPFCNPJ(ByRef vObj As Object, vColore As Boolean, vFormata As Boolean) As Boolean
 
         Dim varPonto As String = "."
-        Dim varTraco As String = ""
         Dim varTXT As String = vObj.Text
         Dim vReturn As Boolean = False
 

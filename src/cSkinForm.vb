@@ -59,9 +59,9 @@ Public Class cSkinForm
                     ' Averages the channel with white twice, moving it two thirds of the way to
                     ' white. For example, R = 30 gives (30 + 510) / 3 = 180, so every channel ends
                     ' between 170 and 255.
-                    Dim rO As Double = CDbl(pnlO.BackColor.R + 255 + 255) / CDbl(3)
-                    Dim gO As Double = CDbl(pnlO.BackColor.G + 255 + 255) / CDbl(3)
-                    Dim bO As Double = CDbl(pnlO.BackColor.B + 255 + 255) / CDbl(3)
+                    Dim rO As Double = (pnlO.BackColor.R + 255 + 255) / 3
+                    Dim gO As Double = (pnlO.BackColor.G + 255 + 255) / 3
+                    Dim bO As Double = (pnlO.BackColor.B + 255 + 255) / 3
                     pnlO.BackColor = Color.FromArgb(CInt(rO), CInt(gO), CInt(bO))
                     pnlO.Visible = False
                 End If
@@ -224,9 +224,9 @@ Public Class cSkinForm
                 With CType(c, DataGridView)
                     .ColumnHeadersDefaultCellStyle.ForeColor = Get_Color(b, 30, 5)
                     ' Grid lines use the header text colour lightened two thirds toward white.
-                    Dim r1 As Double = CDbl(.ColumnHeadersDefaultCellStyle.ForeColor.R + 255 + 255) / CDbl(3)
-                    Dim g1 As Double = CDbl(.ColumnHeadersDefaultCellStyle.ForeColor.G + 255 + 255) / CDbl(3)
-                    Dim b1 As Double = CDbl(.ColumnHeadersDefaultCellStyle.ForeColor.B + 255 + 255) / CDbl(3)
+                    Dim r1 As Double = (.ColumnHeadersDefaultCellStyle.ForeColor.R + 255 + 255) / 3
+                    Dim g1 As Double = (.ColumnHeadersDefaultCellStyle.ForeColor.G + 255 + 255) / 3
+                    Dim b1 As Double = (.ColumnHeadersDefaultCellStyle.ForeColor.B + 255 + 255) / 3
                     .GridColor = Color.FromArgb(CInt(r1), CInt(g1), CInt(b1))
                 End With
             End If

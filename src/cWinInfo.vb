@@ -92,15 +92,15 @@ Public Class cWinInfo
         Unidade = Unidade * 1024
         Unidade = Unidade * 1024
         ' The comparison is strict, so exactly 1 GiB free shows "1024.00 M Bytes".
-        If CDbl(VarEspaco) * 1 > Unidade Then
+        If CDbl(VarEspaco) > Unidade Then
             VarEspaco = Format(CDbl(VarEspaco) / Unidade, "0.00") & " T Bytes"
         Else
             Unidade = Unidade / 1024
-            If CDbl(VarEspaco) * 1 > Unidade Then
+            If CDbl(VarEspaco) > Unidade Then
                 VarEspaco = Format(CDbl(VarEspaco) / Unidade, "0.00") & " G Bytes"
             Else
                 Unidade = Unidade / 1024
-                If CDbl(VarEspaco) * 1 > Unidade Then
+                If CDbl(VarEspaco) > Unidade Then
                     VarEspaco = Format(CDbl(VarEspaco) / Unidade, "0.00") & " M Bytes"
                 Else
                     Unidade = Unidade / 1024
@@ -254,8 +254,7 @@ Public Class cWinInfo
         End Try
         ' SetComputerName always runs, even after the WMI rename fails, and its result is the
         ' return value; the new name takes effect only after a restart.
-        Dim retorno = SetComputerName(varNomeNovo)
-        Return retorno
+        Return SetComputerName(varNomeNovo)
     End Function
 
     Shared Function GetNomeComputador() As String
@@ -368,7 +367,6 @@ Public Class cWinInfo
 
             If proc.MainWindowTitle <> "" Then
                 Dim mProcesso As String = proc.MainWindowTitle.ToLower
-                Dim pid As Integer = proc.Id
                 If mProcesso = varProcesso Then
                     Dim SelectedProcess As Process = Process.GetProcessById(proc.Id)
                     SelectedProcess.Kill()

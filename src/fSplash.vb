@@ -1,9 +1,4 @@
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement.ToolBar
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement.Window
 Imports System.Threading
-Imports System.Net.WebRequestMethods
-Imports MySql.Data.MySqlClient.MySqlConnection
-Imports System.Data.SqlTypes
 Public Enum vRowRet
     Novo = 0
     Existe = 1

@@ -76,7 +76,7 @@ Module mBDRaldevel
 
             ' A new workstation gets the row ID plus one, padded to at least three digits: ID 4
             ' gives "005", ID 1000 gives "1001".
-            _Row("N_Terminal") = Format(vgADOComLoc.GetRowID * 1 + 1, "000")
+            _Row("N_Terminal") = Format(vgADOComLoc.GetRowID + 1, "000")
             _Row("WinCrypto") = cWinInfo.GetWindowsInstalCryptography
 
             vgADOComLoc.UpdateRow()

@@ -413,8 +413,6 @@ Module mForms
             If formType.FullName = formOrigem.FullName Then
                 Dim formInstance = TryCreateFormInstance(formType)
                 If formInstance IsNot Nothing Then
-                    Dim vChk = formInstance.IsHandleCreated AndAlso formInstance.Created
-                    Dim vChk1 = formInstance.Visible
                     Return True
                 End If
             End If

@@ -10,8 +10,7 @@ Module mSistema
             Webserver.Close()
 
             If varVersaoBD <> vgVersaoBuild And varVersaoBD <> "Err" Then
-                Dim varLblX As Label = vlblStatus
-                Atualiza_Versao_EXE(varLblX)
+                Atualiza_Versao_EXE(vlblStatus)
             End If
 
         Catch ex As Exception
@@ -57,9 +56,6 @@ Module mSistema
             DownloadCompleto(varArquivoRAR)
         Else
             MsgBox("Não foi possível atualizar o sistema.", vbInformation, "Aviso")
-            Try
-            Catch ex As Exception
-            End Try
         End If
     End Sub
 
@@ -138,11 +134,6 @@ Module mSistema
             cFile.Apaga_Pasta(App_Path() & "\Atualizacoes", False)
         Else
             MsgBox("Não foi possível atualizar a pasta sistema.", vbInformation, "Aviso")
-
-            Try
-            Catch ex As Exception
-
-            End Try
         End If
     End Sub
 
