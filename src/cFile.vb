@@ -85,13 +85,11 @@ Public Class cFile
     End Function
 
     Public Shared Function FileInfo(ByVal varArquivo As String) As IO.FileInfo
-        Dim vDirInfo As New System.IO.FileInfo(varArquivo)
-        Return vDirInfo
+        Return New System.IO.FileInfo(varArquivo)
     End Function
 
     Public Shared Function DirInfo(ByVal varPasta As String) As System.IO.DirectoryInfo
-        Dim vDirInfo As New System.IO.DirectoryInfo(varPasta)
-        Return vDirInfo
+        Return New System.IO.DirectoryInfo(varPasta)
     End Function
 
     Public Shared Function DirList(ByVal varPath As String, ByVal varArquivo As String, vTipoRet As TipoRet) As List(Of String)
@@ -128,14 +126,11 @@ Public Class cFile
     End Function
 
     Public Shared Function ReadBinario(ByVal varPath As String) As Byte()
-        Dim vDadosB() As Byte = System.IO.File.ReadAllBytes(varPath)
-        Return vDadosB
+        Return System.IO.File.ReadAllBytes(varPath)
     End Function
 
     Public Shared Function ReadtoBase64(ByVal varPath As String) As String
-        Dim vDadosB() As Byte = System.IO.File.ReadAllBytes(varPath)
-        Dim vDadosB64 As String = Convert.ToBase64String(vDadosB)
-        Return vDadosB64
+        Return Convert.ToBase64String(System.IO.File.ReadAllBytes(varPath))
     End Function
 
     Public Shared Function SaveBinariofromBase64(ByVal varPath As String, ByVal varDadosB64 As String) As Boolean
@@ -275,8 +270,7 @@ Public Class cFile
         ' Recursive search. A missing folder or an unreadable subfolder throws, and no partial
         ' list is returned.
         For Each varfile As System.IO.FileInfo In vDirInfo.GetFiles(varArquivo, IO.SearchOption.AllDirectories)
-            Dim vFullPath As String = varfile.FullName
-            vRet.Add(vFullPath)
+            vRet.Add(varfile.FullName)
         Next varfile
         Return vRet
     End Function
@@ -293,8 +287,7 @@ Public Class cFile
         Dim vI As Integer = 0
         For vA As Integer = 0 To vArquivos.Count - 1
             For Each varfile As System.IO.FileInfo In vDirInfo.GetFiles(vArquivos(vA), IO.SearchOption.AllDirectories)
-                Dim vFullPath As String = varfile.FullName
-                vRet = vFullPath
+                vRet = varfile.FullName
                 If vI = vPosition Then Return vRet
                 vI += 1
             Next varfile

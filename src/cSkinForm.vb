@@ -120,8 +120,7 @@ Public Class cSkinForm
         Dim R As Integer = varImg.GetPixel(X, Y).R
         Dim G As Integer = varImg.GetPixel(X, Y).G
         Dim B As Integer = varImg.GetPixel(X, Y).B
-        Dim vColor As Color = Color.FromArgb(R, G, B)
-        Return vColor
+        Return Color.FromArgb(R, G, B)
     End Function
 
 

@@ -227,9 +227,7 @@ Public Class cWinInfo
         varIPAddress = objIPAddress.ToString
         objIPHost = Nothing
 
-        GetEnderecoIP = varIPAddress
-
-        Return GetEnderecoIP
+        Return varIPAddress
     End Function
 
     Shared Function TrocaNomeComputador(ByVal varNomeNovo As String) As Boolean
